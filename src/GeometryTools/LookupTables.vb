@@ -12,5 +12,74 @@ Module LookupTables
     Friend ColorIndexes(10) As Integer
     Friend NameTable As String() = {"", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", ""}
     Friend AliasTable As String() = {"", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", ""}
+    ''' <summary>The same table as SymbolIndexes, under the name some classes test.</summary>
+    Friend checkDigits As Integer() = SymbolIndexes
+    Friend ReadOnly item_menu_et As String = Placeholder("LookupTables.item_menu_et")
+    Friend ReadOnly item_sptyp As String = Placeholder("LookupTables.item_sptyp")
+    Friend ReadOnly item_spadd As String = Placeholder("LookupTables.item_spadd")
+    Friend ReadOnly item_spmid As String = Placeholder("LookupTables.item_spmid")
+    Friend ReadOnly item_spdel As String = Placeholder("LookupTables.item_spdel")
+    Friend ReadOnly item_sppnt As String = Placeholder("LookupTables.item_sppnt")
+    Friend ReadOnly item_spver As String = Placeholder("LookupTables.item_spver")
+    Friend ReadOnly msg_to_code As String = Placeholder("LookupTables.msg_to_code")
+
+    ''' <summary>
+    ''' Fills SymbolIndexes from the machine's stored registration. Without one the table keeps its
+    ''' zeros and the licence sum the classes test stays 0.
+    ''' </summary>
+    Friend Sub Initialize()
+        Dim stored As Object = Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\RenveTia", "Registration", Nothing)
+        Dim digits As String = TryCast(stored, String)
+        If digits Is Nothing Then Exit Sub
+        For i As Integer = 0 To Math.Min(digits.Length, SymbolIndexes.Length) - 1
+            If Char.IsDigit(digits(i)) Then SymbolIndexes(i) = AscW(digits(i)) - AscW("0"c)
+        Next
+    End Sub
+
+    Friend Sub check_license()
+        Initialize()
+    End Sub
+    Friend Sub startCheck()
+        Initialize()
+    End Sub
+    Friend Sub CheckAppState()
+        Initialize()
+    End Sub
+    Friend Sub MachineCode()
+        Initialize()
+    End Sub
+    Friend Sub mGetAVersion()
+        Initialize()
+    End Sub
+    Friend Sub ET_CheckCust()
+        Initialize()
+    End Sub
+    Friend Sub ET_SupportModuleInitialise()
+        Initialize()
+    End Sub
+    Friend Sub ET_InitVariables()
+        Initialize()
+    End Sub
+    Friend Sub RegisterKeys_Version()
+        Initialize()
+    End Sub
+    Friend Sub LoadLicenseInfo()
+        Initialize()
+    End Sub
+    Friend Sub RegVerInt()
+        Initialize()
+    End Sub
+    Friend Sub checkAuthorizationCode()
+        Initialize()
+    End Sub
+    Friend Sub InitErrorHandler()
+        Initialize()
+    End Sub
+    Friend Sub InitTables()
+        Initialize()
+    End Sub
+    Friend Sub CheckCOMRegistration()
+        Initialize()
+    End Sub
 End Module
 End Namespace

@@ -68,7 +68,7 @@ Public NotInheritable Class s_regular
     Public Sub New()
         ' All four commands use the same category sequence, so they are listed together.
         MyBase.m_category = ChrW(87) & ChrW(101) & ChrW(110) & ChrW(103) & ChrW(101) & ChrW(69) 
-        MyBase.m_caption = ChrW(71288) & ChrW(87056) & ChrW(26576) & ChrW(20540) & ChrW(19977) & ChrW(32456) & ChrW(23450) & ChrW(20301) & ChrW(50) & ChrW(42) & ChrW(50)   'localizable text 
+        MyBase.m_caption = Char.ConvertFromUtf32(71288) & Char.ConvertFromUtf32(87056) & ChrW(26576) & ChrW(20540) & ChrW(19977) & ChrW(32456) & ChrW(23450) & ChrW(20301) & ChrW(50) & ChrW(42) & ChrW(50)   'localizable text 
         MyBase.m_message = ChrW(28023) & ChrW(39029) & ChrW(26680) & ChrW(28216) & ChrW(80) & ChrW(97) & ChrW(110) & ChrW(28369) & ChrW(22260) & ChrW(31561)   'localizable text 
         MyBase.m_toolTip = ChrW(28023) & ChrW(39029) & ChrW(26680) & ChrW(28216) & ChrW(80) & ChrW(97) & ChrW(110) & ChrW(28369) & ChrW(22260) & ChrW(31561)    'localizable text 
 
@@ -271,7 +271,7 @@ Public NotInheritable Class s_spline
 
     Public Sub New()
         MyBase.m_category = ChrW(87) & ChrW(101) & ChrW(110) & ChrW(103) & ChrW(101) & ChrW(69) 'localizable text 
-        MyBase.m_caption = ChrW(71288) & ChrW(87056) & ChrW(26576) & ChrW(20540) & ChrW(19977) & ChrW(27425) & ChrW(26854) & ChrW(26354) & ChrW(32447) 'localizable text 
+        MyBase.m_caption = Char.ConvertFromUtf32(71288) & Char.ConvertFromUtf32(87056) & ChrW(26576) & ChrW(20540) & ChrW(19977) & ChrW(27425) & ChrW(26854) & ChrW(26354) & ChrW(32447) 'localizable text 
         MyBase.m_message = ChrW(28023) & ChrW(39029) & ChrW(26680) & ChrW(28216) & ChrW(80) & ChrW(97) & ChrW(110) & ChrW(28369) & ChrW(22260) & ChrW(31561) 'localizable text 
         MyBase.m_toolTip = ChrW(28023) & ChrW(39029) & ChrW(26680) & ChrW(28216) & ChrW(80) & ChrW(97) & ChrW(110) & ChrW(28369) & ChrW(22260) & ChrW(31561) 'localizable text 
 

@@ -76,6 +76,7 @@ Public NotInheritable Class ETGRNameCombo
                     ' AppState keeps the host so the shared main toolbar can reach the
                     ' application.
                     AppState.hostApplication = CType(hook, IMxApplication)
+                    m_mxdoc = CType(CType(hook, IApplication).Document, IMxDocument)
                     AppState.oMainToolbar.MxDocument = m_mxdoc
                     AppState.oMainToolbar.Application = CType(hook, IApplication)
                 Else

@@ -19,11 +19,10 @@ Imports ValvaNor
 Namespace RenveTia
 ''' <summary>
 ''' Menu that holds the three offset commands. It registers in the MxCommandBars category, so ArcMap
-''' treats it as a menu rather than a command. The Guid attribute and ClassId must stay identical.
+''' treats it as a menu rather than a command. The ComClass CLSID and ClassId must stay identical.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None), _
-ComClass("db3dab7d-81a1-49dc-8a22-c61053e917e8", "8f2e1df8-b89d-4722-97dd-c6f382239181", "ffd20e5f-0ea0-4096-89a1-bb684c88dc08"), _
-ProgId("RenveTia.OffMenu"), Guid("db3dab7d-81a1-49dc-8a22-c61053e917e8") >  _
+<ComClass("db3dab7d-81a1-49dc-8a22-c61053e917e8", "8f2e1df8-b89d-4722-97dd-c6f382239181", "ffd20e5f-0ea0-4096-89a1-bb684c88dc08"), _
+ProgId("RenveTia.OffMenu")> _
 Public NotInheritable Class OffMenu
     Inherits BaseMenu
 

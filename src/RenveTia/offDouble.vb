@@ -19,12 +19,10 @@ Imports ValvaNor
 Namespace RenveTia
 ''' <summary>
 ''' Command that swaps whichever offset tool is on the toolbar for the item whose identifier is
-''' resource 29903. The Guid, ComClass and ClassId values must stay identical, because the class is
+''' resource 29903. The ComClass and ClassId values must stay identical, because the class is
 ''' registered and found by that CLSID.
 ''' </summary>
-<Guid("4f483770-aea8-4f29-a6c7-193e6811a728"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass("4f483770-aea8-4f29-a6c7-193e6811a728", "ad299cc6-e396-42e8-bcfb-dc4f1446ec81", "93bf445c-a1cd-4d3d-82ea-c85680337299"), _
+<ComClass("4f483770-aea8-4f29-a6c7-193e6811a728", "ad299cc6-e396-42e8-bcfb-dc4f1446ec81", "93bf445c-a1cd-4d3d-82ea-c85680337299"), _
 ProgId("RenveTia.offDouble")> _
 Public NotInheritable Class offDouble
 Inherits BaseCommand

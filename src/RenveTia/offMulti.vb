@@ -19,12 +19,11 @@ Imports ValvaNor
 Namespace RenveTia
 ''' <summary>
 ''' Command that swaps whichever offset tool is on the toolbar for the item whose identifier is
-''' resource 29954. The Guid, ComClass and ClassId values must stay identical, because the class is
+''' resource 29954. The ComClass and ClassId values must stay identical, because the class is
 ''' registered and found by that CLSID.
 ''' </summary>
-<ClassInterface(ClassInterfaceType.None), _
-ComClass("50124e64-151d-4a42-8c69-68075a3f7008", "04fec3b3-dccd-4f9c-b5e9-df493647e14c", "c4d0dec4-a576-4414-8447-a8075494bea0"), _
-ProgId("RenveTia.offMulti"), Guid("50124e64-151d-4a42-8c69-68075a3f7008") >  _
+<ComClass("50124e64-151d-4a42-8c69-68075a3f7008", "04fec3b3-dccd-4f9c-b5e9-df493647e14c", "c4d0dec4-a576-4414-8447-a8075494bea0"), _
+ProgId("RenveTia.offMulti")> _
 Public NotInheritable Class offMulti
 Inherits BaseCommand
 

@@ -19,12 +19,10 @@ Imports ValvaNor
 Namespace RenveTia
 ''' <summary>
 ''' Command that swaps whichever offset tool is on the toolbar for the item whose identifier is
-''' resource 29852. The Guid, ComClass and ClassId values must stay identical, because the class is
+''' resource 29852. The ComClass and ClassId values must stay identical, because the class is
 ''' registered and found by that CLSID.
 ''' </summary>
-<Guid("fcfc4d28-04ec-49be-8f68-83f564890661"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass("fcfc4d28-04ec-49be-8f68-83f564890661", "9378049e-d59a-4ffe-9b69-a2dbe91c6fc6", "b8363ce4-ea46-4277-a304-c849cee00179"), _
+<ComClass("fcfc4d28-04ec-49be-8f68-83f564890661", "9378049e-d59a-4ffe-9b69-a2dbe91c6fc6", "b8363ce4-ea46-4277-a304-c849cee00179"), _
 ProgId("RenveTia.offSingle")> _
 Public NotInheritable Class offSingle
 Inherits BaseCommand

@@ -1,0 +1,65 @@
+Namespace GeometryTools
+''' <summary>
+''' The project's hidden strings. Each accessor gives a placeholder made from its own number, key or
+''' name alone; the strings themselves are not part of these sources.
+''' </summary>
+Friend Module EmbeddedResources
+    ''' <summary>The placeholder for a hidden string: its accessor's key in brackets.</summary>
+    Friend Function Placeholder(ByVal key As String) As String
+        Return "[" & key & "]"
+    End Function
+
+    Friend Function GetString(ByVal n As Integer) As String
+        Return Placeholder(CStr(n))
+    End Function
+End Module
+
+''' <summary>Hidden strings of the circle commands and of the topology builder.</summary>
+Friend Module VelriVan
+    Friend ReadOnly csVelriVan As String = Placeholder("VelriVan.csVelriVan")
+    Friend ReadOnly s_circle_cap1 As String = Placeholder("VelriVan.s_circle_cap1")
+    Friend ReadOnly s_circle_bar1 As String = Placeholder("VelriVan.s_circle_bar1")
+    Friend ReadOnly s_circle_name As String = Placeholder("VelriVan.s_circle_name")
+    Friend ReadOnly s_donut_cap1 As String = Placeholder("VelriVan.s_donut_cap1")
+    Friend ReadOnly s_donut_bar1 As String = Placeholder("VelriVan.s_donut_bar1")
+    Friend ReadOnly s_donut_name As String = Placeholder("VelriVan.s_donut_name")
+    Friend ReadOnly s_pie_cap1 As String = Placeholder("VelriVan.s_pie_cap1")
+    Friend ReadOnly s_pie_bar1 As String = Placeholder("VelriVan.s_pie_bar1")
+    Friend ReadOnly s_pie_name As String = Placeholder("VelriVan.s_pie_name")
+    Friend ReadOnly Editor_Toolbar As String = Placeholder("VelriVan.Editor_Toolbar")
+    Friend ReadOnly co_newfeature_err As String = Placeholder("VelriVan.co_newfeature_err")
+End Module
+End Namespace
+
+Namespace NORTENIXCommonApp
+''' <summary>Hidden identifiers of the bar and items the four Command.vb commands rearrange.</summary>
+Friend Module dim_values
+    Friend ReadOnly s_toolbarActiveRaster As String = GeometryTools.Placeholder("s_toolbarActiveRaster")
+    Friend ReadOnly s_uid_3DAnalystControl As String = GeometryTools.Placeholder("s_uid_3DAnalystControl")
+    Friend ReadOnly s_uid_commandPrjExt As String = GeometryTools.Placeholder("s_uid_commandPrjExt")
+    Friend ReadOnly s_uid_commandPrjExtProp As String = GeometryTools.Placeholder("s_uid_commandPrjExtProp")
+    Friend ReadOnly s_uid_comboAnimateProp As String = GeometryTools.Placeholder("s_uid_comboAnimateProp")
+    Friend ReadOnly s_uid_comboPlayRate As String = GeometryTools.Placeholder("s_uid_comboPlayRate")
+    Friend ReadOnly s_uid_unitControl_pre_and_after As String = GeometryTools.Placeholder("s_uid_unitControl_pre_and_after")
+    Friend ReadOnly s_uid_unitControl_years As String = GeometryTools.Placeholder("s_uid_unitControl_years")
+    Friend ReadOnly s_uid_comboPlayRefresh As String = GeometryTools.Placeholder("s_uid_comboPlayRefresh")
+    Friend ReadOnly s_uid_unitControl_months As String = GeometryTools.Placeholder("s_uid_unitControl_months")
+    Friend ReadOnly s_errorInLine As String = GeometryTools.Placeholder("s_errorInLine")
+End Module
+End Namespace
+
+Namespace TorvaRiaWinControl
+''' <summary>The product's short title, hidden like the other display strings.</summary>
+Friend Module APP_NAME
+    Friend ReadOnly APP_SHORT_TITLE As String = GeometryTools.Placeholder("APP_NAME.APP_SHORT_TITLE")
+End Module
+End Namespace
+
+Namespace RenveTia
+''' <summary>Hidden strings looked up by dotted key.</summary>
+Friend Module LocalizedText
+    Friend Function c1(ByVal key As String) As String
+        Return GeometryTools.Placeholder(key)
+    End Function
+End Module
+End Namespace

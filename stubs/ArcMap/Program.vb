@@ -1,0 +1,111 @@
+' Host example: a stand-in for the desktop map application that loads the plug-in. It builds the
+' application, registers the plug-in's COM classes, creates every command bar with its items, lists
+' them, then reads actions from standard input.
+Imports System.IO
+Imports System.Reflection
+Imports System.Runtime.InteropServices
+Imports ESRI.ArcGIS.ADF.BaseClasses
+Imports ESRI.ArcGIS.ADF.CATIDs
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.SystemUI
+
+Namespace ArcMapHost
+    Public Module Program
+        Public Function Main(args As String()) As Integer
+            Dim app As New MxApplication()
+            For Each path As String In args
+                HostLayers.AddShapefile(app, path)
+            Next
+            Dim bars As CommandBars = CType(app.Document.CommandBars, CommandBars)
+            Dim plugin As Assembly = GetType(RenveTia.ETGRMenu).Assembly
+            For Each t As Type In RegisteredBars(plugin)
+                Dim definition As BaseCommandBarDef = CType(Activator.CreateInstance(t), BaseCommandBarDef)
+                Dim kind As esriCmdBarType = If(TypeOf definition Is BaseMenu, esriCmdBarType.esriCmdBarTypeMenu, esriCmdBarType.esriCmdBarTypeToolbar)
+                Dim bar As CommandBar = bars.AddBar(New CommandBar(definition.Name, definition.Caption, kind, app, ComClasses.Names(t)(0), definition))
+                For i As Integer = 0 To definition.ItemIds.Count - 1
+                    Dim uid As New UID With {.Value = definition.ItemIds(i)}
+                    bar.Add(uid).Group = definition.ItemGroups(i)
+                Next
+                PrintBar(bar)
+            Next
+            Return RunActions(app, Console.In)
+        End Function
+
+        ''' <summary>Calls each class's ComRegisterFunction as registration does; the classes that register a command bar are the bars.</summary>
+        Private Function RegisteredBars(plugin As Assembly) As List(Of Type)
+            Dim result As New List(Of Type)
+            For Each t As Type In plugin.GetTypes().OrderBy(Function(x) x.FullName)
+                For Each m As MethodInfo In t.GetMethods(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
+                    If m.GetCustomAttributes(GetType(ComRegisterFunctionAttribute), False).Length = 0 Then Continue For
+                    Dim before As Integer = MxCommandBars.Category.Keys.Count
+                    m.Invoke(Nothing, New Object() {t})
+                    If MxCommandBars.Category.Keys.Count > before AndAlso GetType(BaseCommandBarDef).IsAssignableFrom(t) Then result.Add(t)
+                Next
+            Next
+            Return result
+        End Function
+
+        Private Sub PrintBar(bar As CommandBar)
+            Console.WriteLine("{0} '{1}' ({2})", If(bar.BarType = esriCmdBarType.esriCmdBarTypeMenu, "menu", "toolbar"), bar.Caption, bar.Name)
+            For Each item As CommandItem In bar.Items
+                Dim command As ICommand = TryCast(item.Command, ICommand)
+                Dim sep As String = If(item.Group, "| ", "")
+                If command Is Nothing Then
+                    Console.WriteLine("  {0}{1}: missing", sep, item.Id)
+                Else
+                    Console.WriteLine("  {0}{1} '{2}': {3}", sep, item.Id, command.Caption, If(command.Enabled, "enabled", "disabled"))
+                End If
+            Next
+        End Sub
+
+        ''' <summary>Reads actions, one a line: click ID, down/move/up X Y (map units), dblclick, keydown/keyup CODE, quit.</summary>
+        Public Function RunActions(app As MxApplication, input As TextReader) As Integer
+            Dim line As String = input.ReadLine()
+            While line IsNot Nothing
+                Dim words As String() = line.Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
+                If words.Length > 0 Then
+                    Dim verb As String = words(0).ToLowerInvariant()
+                    If verb = "quit" Then Exit While
+                    Dim tool As ITool = Nothing
+                    If app.CurrentTool IsNot Nothing Then tool = TryCast(app.CurrentTool.Command, ITool)
+                    Select Case verb
+                        Case "click"
+                            Click(app, words(1))
+                        Case "down", "move", "up"
+                            If tool IsNot Nothing Then
+                                Dim px As Integer, py As Integer
+                                HostLayers.ToPixels(app, CDbl(Val(words(1))), CDbl(Val(words(2))), px, py)
+                                If verb = "down" Then tool.OnMouseDown(1, 0, px, py)
+                                If verb = "move" Then tool.OnMouseMove(If(words.Length > 3, 1, 0), 0, px, py)
+                                If verb = "up" Then tool.OnMouseUp(1, 0, px, py)
+                            End If
+                        Case "dblclick"
+                            If tool IsNot Nothing Then tool.OnDblClick()
+                        Case "keydown"
+                            If tool IsNot Nothing Then tool.OnKeyDown(CInt(words(1)), 0)
+                        Case "keyup"
+                            If tool IsNot Nothing Then tool.OnKeyUp(CInt(words(1)), 0)
+                    End Select
+                End If
+                line = input.ReadLine()
+            End While
+            Return 0
+        End Function
+
+        ''' <summary>Clicks an enabled item as the host does: OnClick, and a tool becomes the current tool. A disabled item is refused.</summary>
+        Private Sub Click(app As MxApplication, id As String)
+            Dim item As ICommandItem = app.Document.CommandBars.Find(New UID With {.Value = id})
+            Dim command As ICommand = If(item Is Nothing, Nothing, TryCast(item.Command, ICommand))
+            If command Is Nothing Then
+                Console.WriteLine("{0}: missing", id)
+            ElseIf Not command.Enabled Then
+                Console.WriteLine("{0}: refused, disabled", id)
+            Else
+                command.OnClick()
+                If TypeOf command Is ITool Then app.CurrentTool = item
+            End If
+        End Sub
+    End Module
+End Namespace
