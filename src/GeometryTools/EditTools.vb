@@ -304,9 +304,9 @@ Namespace GeometryTools
                         pCurve.Project(pMapSRef)
                         Select Case sGenType
                             Case "Densify by angle"
-                                pCurve.Densify(iPar0, iPar1)
-                            Case Else
                                 pCurve.DensifyByAngle(iPar0, iPar1)
+                            Case Else
+                                pCurve.Densify(iPar0, iPar1)
                         End Select
 
                         ' An empty result is not written. The flag only triggers one warning after

@@ -43,6 +43,42 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("1")>  _
+        Public Property DenTol1() As Double
+            Get
+                Return CType(Me("DenTol1"),Double)
+            End Get
+            Set
+                Me("DenTol1") = value
+            End Set
+        End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("0")>  _
+        Public Property DenTol2() As Double
+            Get
+                Return CType(Me("DenTol2"),Double)
+            End Get
+            Set
+                Me("DenTol2") = value
+            End Set
+        End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+        Public Property GenParEach() As Boolean
+            Get
+                Return CType(Me("GenParEach"),Boolean)
+            End Get
+            Set
+                Me("GenParEach") = value
+            End Set
+        End Property
     End Class
 End Namespace
 

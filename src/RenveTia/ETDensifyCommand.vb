@@ -121,7 +121,7 @@ Public NotInheritable Class ETDensifyCommand
     End Property
 
 #Region "Additional Methods"
-    Private Sub ETGetEnabled()
+    Private Sub ETGetEnabled() Handles m_pEditorEvents.OnStartEditing, m_pEditorEvents.OnCurrentLayerChanged
 
         Try
             ' On any exception the command is disabled as well as the error being shown.
@@ -138,7 +138,7 @@ Public NotInheritable Class ETDensifyCommand
     'Nothing
     'Purpose:
     'enable the button state
-    Private Sub ETGetEnabledForGMap()
+    Private Sub ETGetEnabledForGMap() Handles m_pEditorEvents.OnStopEditing
 
         Try
             ' Unlike ETGetEnabled, an exception here leaves m_booEnabled at its previous value.

@@ -9,7 +9,73 @@ Namespace ESRI.ArcGIS.Framework
         ReadOnly Property Document As IDocument
         Property CurrentTool As ICommandItem
         ReadOnly Property hWnd As Integer
+        ReadOnly Property StatusBar As IStatusBar
+        Function FindExtensionByName(extensionName As String) As Object
+        Function FindExtensionByCLSID(extensionCLSID As UID) As Object
     End Interface
+
+    Public Interface IStepProgressor
+        Property MinRange As Integer
+        Property MaxRange As Integer
+        Property StepValue As Integer
+        Property Position As Integer
+        Property Message As String
+        Sub [Step]()
+        Sub Show()
+        Sub Hide()
+    End Interface
+
+    Public Interface IStatusBar
+        Property Message(pane As Integer) As String
+        ReadOnly Property ProgressBar As IStepProgressor
+    End Interface
+
+    Public Interface IMouseCursor
+        Sub SetCursor(cursor As Object)
+    End Interface
+
+    ''' <summary>The mouse pointer's shape: drawing is not rebuilt, so setting it changes nothing.</summary>
+    Public Class MouseCursor
+        Implements IMouseCursor
+        Public Sub SetCursor(cursor As Object) Implements IMouseCursor.SetCursor
+        End Sub
+    End Class
+
+    ''' <summary>The status bar: its panes' text and its step progressor.</summary>
+    Public Class StatusBar
+        Implements IStatusBar, IStepProgressor
+        Private ReadOnly m_messages As New Dictionary(Of Integer, String)
+        Public Property Message(pane As Integer) As String Implements IStatusBar.Message
+            Get
+                Dim text As String = ""
+                m_messages.TryGetValue(pane, text)
+                Return text
+            End Get
+            Set(value As String)
+                m_messages(pane) = value
+            End Set
+        End Property
+        Public ReadOnly Property ProgressBar As IStepProgressor Implements IStatusBar.ProgressBar
+            Get
+                Return Me
+            End Get
+        End Property
+        Public Property MinRange As Integer Implements IStepProgressor.MinRange
+        Public Property MaxRange As Integer = 100 Implements IStepProgressor.MaxRange
+        Public Property StepValue As Integer = 1 Implements IStepProgressor.StepValue
+        Public Property Position As Integer Implements IStepProgressor.Position
+        Public Property ProgressMessage As String Implements IStepProgressor.Message
+        Public Property Visible As Boolean
+        Public Sub [Step]() Implements IStepProgressor.Step
+            Position = Math.Min(MaxRange, Position + StepValue)
+        End Sub
+        Public Sub Show() Implements IStepProgressor.Show
+            Visible = True
+        End Sub
+        Public Sub Hide() Implements IStepProgressor.Hide
+            Visible = False
+        End Sub
+    End Class
 
     Public Interface IDocument
         ReadOnly Property CommandBars As ICommandBars
