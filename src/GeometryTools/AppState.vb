@@ -12,6 +12,13 @@ Friend Module AppState
     Friend helpFile As String = IO.Path.ChangeExtension(GetType(AppState).Assembly.Location, ".chm")
     Friend oMainToolbar As New MainToolbar
 
+    ''' <summary>An attribute rule of a field: what its value becomes when a feature is split, paired or joined.</summary>
+    Friend Class attRulesX
+        Friend split As String
+        Friend pair As String
+        Friend union As String
+    End Class
+
     ''' <summary>Opens the help file at a topic, where the help file is present.</summary>
     Friend Sub ET_ShowHelp(ByVal helpId As Integer, ByVal topic As String)
         If Not IO.File.Exists(helpFile) Then Exit Sub

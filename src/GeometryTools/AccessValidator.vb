@@ -1,0 +1,32 @@
+Namespace GeometryTools
+''' <summary>
+''' The registration checks of the module functions: each pair reads the machine's stored registration
+''' and tests it as the licence check of the commands does. Unregistered, the functions refuse feature
+''' classes of 100 or more features.
+''' </summary>
+Friend Module AccessValidator
+    ''' <summary>Hidden message texts looked up by key.</summary>
+    Friend ReadOnly etResources As New HiddenStrings("etResources")
+
+    Friend Function GetRegistrationKey() As String
+        Return LookupTables.StoredRegistration()
+    End Function
+
+    Friend Function IsRegistered(ByVal sKey As Object) As Boolean
+        Return LookupTables.IsValidRegistration(TryCast(sKey, String))
+    End Function
+End Module
+
+''' <summary>A table of hidden strings looked up by key: each key gives its placeholder.</summary>
+Friend Class HiddenStrings
+    Private ReadOnly m_name As String
+
+    Friend Sub New(ByVal sName As String)
+        m_name = sName
+    End Sub
+
+    Friend Function GetString(ByVal sKey As String) As String
+        Return Placeholder(m_name & "." & sKey)
+    End Function
+End Class
+End Namespace
