@@ -59,6 +59,77 @@ Partial Friend Class AdminForm
         AddHandler List1.Click, AddressOf List1_Click
     End Sub
 
+    ' The handlers the constructor names. Nothing in the sources says what they did beyond the
+    ' names of their controls, so they do nothing.
+    Private Sub ListDomain_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub ListSubtype_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub List1_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub TabPage1_Enter(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub TabPage2_Enter(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub pFlexGridAtt_CellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+    End Sub
+
+    Private Sub pFlexGridAtt_EditingControlShowing(ByVal sender As Object, ByVal e As DataGridViewEditingControlShowingEventArgs)
+    End Sub
+
+    Private Sub pFlexGridAtt_CellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+    End Sub
+
+    Private Sub pFlexGridAtt_CellMouseUp(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs)
+    End Sub
+
+    Private Sub pFlexGridAtt_CellContentClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+    End Sub
+
+    Private Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub Button2_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub Button4_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub Button5_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub CmdPasteToSelected_Click(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub CmbSource_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub CmbVerTarget_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub CmbTarget_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub CmbTarget_MouseLeave(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub CmbTarget_Leave(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub CmbVerSource_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub ChkAllow_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub TxtPass_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
+    End Sub
+
 	Public WriteOnly Property MxDocument() As ESRI.ArcGIS.ArcMapUI.IMxDocument
 		Set(ByVal Value As ESRI.ArcGIS.ArcMapUI.IMxDocument)
 			m_pMxDoc = Value

@@ -11,6 +11,37 @@ Friend Module AppState
     Friend hostApplication As Object
     Friend helpFile As String = IO.Path.ChangeExtension(GetType(AppState).Assembly.Location, ".chm")
     Friend oMainToolbar As New MainToolbar
+    ''' <summary>The split-by-area tool's non-modal dialog.</summary>
+    Friend splitAreaDialog As SplitAreaForm
+    ''' <summary>The identify windows: polyline, polygon, nearest point and segment characteristics.</summary>
+    Friend ET_Win As IdentifyForm
+    Friend infoWindow As IdentifyForm
+    Friend g_pListNotices As IdentifyForm
+    Friend ET_frmSegmentCharacteristics As IdentifyForm
+    ''' <summary>The base-map form naming the base layer and its model field.</summary>
+    Friend m_frmBaseMap As BaseMapForm
+    Friend ET_Win_Localization As String
+    Friend ET_Mess As String
+    Friend ET_SelectionColor As String
+    Friend m_OKtoTrackPoly As Boolean
+    Friend currentTool As String
+
+    ''' <summary>
+    ''' The owner of a window, as user32's SetWindowLong with nIndex -8 sets it, done the managed way:
+    ''' the form of hWnd gets the form whose handle is dwNewLong as its Owner, when there is one. Returns
+    ''' the previous owner's handle, 0 if none.
+    ''' </summary>
+    Friend Function SetWindowLong(ByVal hWnd As Integer, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
+        Dim pForm As Form = TryCast(Control.FromHandle(New IntPtr(hWnd)), Form)
+        If pForm Is Nothing Then Return 0
+        Dim pOldOwner As Form = pForm.Owner
+        If nIndex = -8 Then
+            Dim pNewOwner As Form = TryCast(Control.FromHandle(New IntPtr(dwNewLong)), Form)
+            If pNewOwner IsNot Nothing AndAlso pNewOwner IsNot pForm Then pForm.Owner = pNewOwner
+        End If
+        If pOldOwner Is Nothing Then Return 0
+        Return pOldOwner.Handle.ToInt32
+    End Function
 
     ''' <summary>Opens the help file at a topic, where the help file is present.</summary>
     Friend Sub ET_ShowHelp(ByVal helpId As Integer, ByVal topic As String)

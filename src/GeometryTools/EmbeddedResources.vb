@@ -12,6 +12,11 @@ Friend Module EmbeddedResources
     Friend Function GetString(ByVal n As Integer) As String
         Return Placeholder(CStr(n))
     End Function
+
+    ''' <summary>The same as GetString.</summary>
+    Friend Function azf(ByVal n As Integer) As String
+        Return GetString(n)
+    End Function
 End Module
 
 ''' <summary>Hidden strings of the circle commands and of the topology builder.</summary>

@@ -93,7 +93,7 @@ Partial Friend Class ParameterDialog
                 n = MethodComboBox.Items.Add(EmbeddedResources.azf(84330))
                 n = MethodComboBox.Items.Add(EmbeddedResources.azf(84349))
                 n = MethodComboBox.Items.Add(EmbeddedResources.azf(84370))
-            Case Else : Close()
+            Case Else : Close() : Return ""
 
         End Select
         ' Exactly one side is always checked, and a False bLeft means right.
@@ -132,6 +132,97 @@ Partial Friend Class ParameterDialog
         getModalResult = checkResult(sMethod)
         Me.Close()
     End Function
+
+    ''' <summary>
+    ''' The answer after OK: the method and the values of the boxes the method shows, then the side
+    ''' (True for left) where it shows one, joined by commas; "" when the dialog was not closed by OK.
+    ''' </summary>
+    Private Function checkResult(ByVal sMethod As String) As String
+        If Not bDone Then Return ""
+        Select Case sMethod
+            Case EmbeddedResources.azf(5611)
+                Return MethodComboBox.Text & "," & DefaultBox1.Text & "," & DefaultBox2.Text
+            Case EmbeddedResources.azf(15415)
+                Return MethodComboBox.Text & "," & DefaultBox1.Text & "," & DefaultBox2.Text & "," & DefaultBox3.Text & "," & CStr(LeftOption.Checked)
+            Case EmbeddedResources.azf(83286)
+                Return MethodComboBox.Text & "," & DefaultBox1.Text & "," & DefaultBox2.Text & "," & CStr(LeftOption.Checked)
+            Case Else
+                Return ""
+        End Select
+    End Function
+
+    ''' <summary>True when the text fits its type: any text for "Continuous", else a number (negative only with bNeg).</summary>
+    Private Function ET_BoxOK(ByVal sText As String, ByVal sBoxType As String, ByVal bNeg As Boolean) As Boolean
+        If sBoxType = "Continuous" Then Return True
+        If Not IsNumeric(sText) Then Return False
+        Return bNeg OrElse CDbl(sText) >= 0
+    End Function
+
+    ''' <summary>bAllOK: a method is chosen and every box in use holds a value of its type (the third one only while shown).</summary>
+    Private Sub ET_CheckValues()
+        bAllOK = MethodComboBox.Text <> "" AndAlso ET_BoxOK(DefaultBox1.Text, sType, bMinus) AndAlso ET_BoxOK(DefaultBox2.Text, sType2, bMinus2)
+        If bAllOK AndAlso DefaultBox3.Visible Then bAllOK = ET_BoxOK(DefaultBox3.Text, sType3, bMinus3)
+    End Sub
+
+    ''' <summary>Lets through what a box of its type can hold: digits, a point and, with bNeg, a minus sign; anything for "Continuous".</summary>
+    Private Sub ET_FilterKey(ByVal e As KeyPressEventArgs, ByVal sBoxType As String, ByVal bNeg As Boolean)
+        If sBoxType = "Continuous" OrElse Char.IsControl(e.KeyChar) OrElse Char.IsDigit(e.KeyChar) Then Exit Sub
+        If e.KeyChar = "."c OrElse (bNeg AndAlso e.KeyChar = "-"c) Then Exit Sub
+        e.Handled = True
+    End Sub
+
+    Private Sub MethodComboBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
+        ET_CheckValues()
+    End Sub
+
+    Private Sub DefaultBox1_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        ET_CheckValues()
+    End Sub
+
+    Private Sub DefaultBox2_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        ET_CheckValues()
+    End Sub
+
+    Private Sub DefaultBox3_TextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        ET_CheckValues()
+    End Sub
+
+    Private Sub DefaultBox1_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        ET_FilterKey(e, sType, bMinus)
+    End Sub
+
+    Private Sub DefaultBox2_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        ET_FilterKey(e, sType2, bMinus2)
+    End Sub
+
+    Private Sub DefaultBox3_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
+        ET_FilterKey(e, sType3, bMinus3)
+    End Sub
+
+    ''' <summary>The hint of a box while it has the focus is its type, where one is given.</summary>
+    Private Sub DefaultBox1_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
+        If sType <> "" Then HintToolTip.Show(sType, DefaultBox1, 0, DefaultBox1.Height)
+    End Sub
+
+    Private Sub DefaultBox1_LostFocus(ByVal sender As Object, ByVal e As EventArgs)
+        HintToolTip.Hide(DefaultBox1)
+    End Sub
+
+    Private Sub DefaultBox3_GotFocus(ByVal sender As Object, ByVal e As EventArgs)
+        If sType3 <> "" Then HintToolTip.Show(sType3, DefaultBox3, 0, DefaultBox3.Height)
+    End Sub
+
+    Private Sub DefaultBox3_LostFocus(ByVal sender As Object, ByVal e As EventArgs)
+        HintToolTip.Hide(DefaultBox3)
+    End Sub
+
+    ''' <summary>Closes the dialog with the answer when the values are valid; otherwise it stays open.</summary>
+    Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs)
+        ET_CheckValues()
+        If Not bAllOK Then Exit Sub
+        bDone = True
+        Me.DialogResult = DialogResult.OK
+    End Sub
 
 End Class
 End Namespace
