@@ -12,6 +12,11 @@ Friend Module AppState
     Friend helpFile As String = IO.Path.ChangeExtension(GetType(AppState).Assembly.Location, ".chm")
     Friend oMainToolbar As New MainToolbar
 
+    ''' <summary>An attribute rule of a layer's field; split names how the value is shared out when a feature is split.</summary>
+    Public Class attRulesX
+        Public split As String
+    End Class
+
     ''' <summary>Opens the help file at a topic, where the help file is present.</summary>
     Friend Sub ET_ShowHelp(ByVal helpId As Integer, ByVal topic As String)
         If Not IO.File.Exists(helpFile) Then Exit Sub

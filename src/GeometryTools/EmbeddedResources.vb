@@ -28,6 +28,20 @@ Friend Module VelriVan
     Friend ReadOnly s_pie_name As String = Placeholder("VelriVan.s_pie_name")
     Friend ReadOnly Editor_Toolbar As String = Placeholder("VelriVan.Editor_Toolbar")
     Friend ReadOnly co_newfeature_err As String = Placeholder("VelriVan.co_newfeature_err")
+
+    ''' <summary>Hidden strings of the topology builder. pt_Separator joins a node's x and y; its placeholder's
+    ''' bracket appears in no formatted number, so two nodes never share a key.</summary>
+    Friend NotInheritable Class pub
+        Friend Shared ReadOnly mn_Parser As String = Placeholder("VelriVan.pub.mn_Parser")
+        Friend Shared ReadOnly msg_percentParsed As String = Placeholder("VelriVan.pub.msg_percentParsed")
+        Friend Shared ReadOnly pt_Separator As String = Placeholder("VelriVan.pub.pt_Separator")
+        Friend Shared ReadOnly msg_TopologyError As String = Placeholder("VelriVan.pub.msg_TopologyError")
+        Friend Shared ReadOnly mn_deleteDangles As String = Placeholder("VelriVan.pub.mn_deleteDangles")
+        Friend Shared ReadOnly mn_createPolygons As String = Placeholder("VelriVan.pub.mn_createPolygons")
+        Friend Shared ReadOnly mn_encloseList As String = Placeholder("VelriVan.pub.mn_encloseList")
+        Friend Shared ReadOnly mn_reconstruct_each_ring As String = Placeholder("VelriVan.pub.mn_reconstruct_each_ring")
+        Friend Shared ReadOnly mn_findInnerRings As String = Placeholder("VelriVan.pub.mn_findInnerRings")
+    End Class
 End Module
 End Namespace
 

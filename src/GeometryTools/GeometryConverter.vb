@@ -439,5 +439,35 @@ exit_sub:
         End Try
     End Function
 
+    ''' <summary>
+    ''' The polygons a bag of polylines encloses, as a geometry bag. The lines, which must meet only at their ends, go
+    ''' through ETE_CreateMemPlines, clsTopology (dangles removed, rings built, holes attached to the rings around
+    ''' them) and ETE_CreateArcPolygons, so circular arcs come back as arcs. bShowProgress shows clsTopology's
+    ''' progress form. Returns Nothing when a step fails or is cancelled.
+    ''' </summary>
+    Public Function GetPolygomsGeometryBagFromPolylines(ByVal pPolylines As IGeometryCollection, ByVal pApp As IApplication, ByVal bShowProgress As Boolean) As IGeometryCollection
+        Dim iCancel As Integer = 0
+        Dim frmProg As frmRun = Nothing
+        Try
+            Dim plineList As List(Of clsET_Pline) = ETE_CreateMemPlines(pPolylines, "", iCancel)
+            If plineList Is Nothing OrElse iCancel = -1 Then Return Nothing
+            If bShowProgress Then frmProg = New frmRun
+            Dim pTopology As New clsTopology
+            ' A successful read returns minus the node count; every positive value is an error or a cancel.
+            If pTopology.createTopologyM(plineList, frmProg) > 0 Then Return Nothing
+            If pTopology.removeDangles(frmProg) <> frmRun.enumReturn.uSUCCESS Then Return Nothing
+            If pTopology.constructPolygons(frmProg) <> frmRun.enumReturn.uSUCCESS Then Return Nothing
+            Dim polygonList As List(Of clsET_Polygon) = pTopology.createPolygonsM(frmProg)
+            If polygonList Is Nothing Then Return Nothing
+            Return ETE_CreateArcPolygons(polygonList, iCancel)
+        Finally
+            If frmProg IsNot Nothing Then frmProg.Dispose()
+        End Try
+    End Function
+
+    Public Function ET_GenerateIntersectArea(ByVal pPolylines As IGeometryCollection, ByVal pApp As IApplication, ByVal bShowProgress As Boolean) As IGeometryCollection
+        Return GetPolygomsGeometryBagFromPolylines(pPolylines, pApp, bShowProgress)
+    End Function
+
 End Module
 End Namespace

@@ -107,7 +107,7 @@ Public Class clsTopology
                 'attribute data from geometry.
                 While progVisible
                     'APPLY focus to program to update form index object - necessary through interop calls
-                    ComputeProgressStep(CInt(nTotal), tStep, nMod)
+                    ComputeProgressStep(100, tStep, nMod)
                     ' This block runs at most once, because the Exit While below ends it after the
                     ' first pass. CInt throws for a file longer than Integer.MaxValue bytes, and
                     ' only when a progress form is given.
@@ -161,7 +161,7 @@ Public Class clsTopology
 
                         ' Points with x or y exactly 0.0, or type -1, are not kept. (0, 0, -1) is
                         ' the marker createPolygons writes between rings.
-                        If x <> 0.0 And y <> 0.0 And t <> -1 Then
+                        If Not (x = 0.0 And y = 0.0 And t = -1) Then
                             tpList.Add(New clsTopPnt(x, y, t))
                         End If
                     Next rID
@@ -286,7 +286,7 @@ Public Class clsTopology
                         y = pl.Points.Item(rID).y
                         t = pl.Points.Item(rID).PointType
 
-                        If x <> 0.0 And y <> 0.0 And t <> -1 Then
+                        If Not (x = 0.0 And y = 0.0 And t = -1) Then
                             tpList.Add(New clsTopPnt(x, y, t))
                         End If
                     Next rID
