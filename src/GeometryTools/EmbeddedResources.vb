@@ -19,21 +19,6 @@ Friend Module EmbeddedResources
     End Function
 End Module
 
-''' <summary>Hidden strings of the circle commands and of the topology builder.</summary>
-Friend Module VelriVan
-    Friend ReadOnly csVelriVan As String = Placeholder("VelriVan.csVelriVan")
-    Friend ReadOnly s_circle_cap1 As String = Placeholder("VelriVan.s_circle_cap1")
-    Friend ReadOnly s_circle_bar1 As String = Placeholder("VelriVan.s_circle_bar1")
-    Friend ReadOnly s_circle_name As String = Placeholder("VelriVan.s_circle_name")
-    Friend ReadOnly s_donut_cap1 As String = Placeholder("VelriVan.s_donut_cap1")
-    Friend ReadOnly s_donut_bar1 As String = Placeholder("VelriVan.s_donut_bar1")
-    Friend ReadOnly s_donut_name As String = Placeholder("VelriVan.s_donut_name")
-    Friend ReadOnly s_pie_cap1 As String = Placeholder("VelriVan.s_pie_cap1")
-    Friend ReadOnly s_pie_bar1 As String = Placeholder("VelriVan.s_pie_bar1")
-    Friend ReadOnly s_pie_name As String = Placeholder("VelriVan.s_pie_name")
-    Friend ReadOnly Editor_Toolbar As String = Placeholder("VelriVan.Editor_Toolbar")
-    Friend ReadOnly co_newfeature_err As String = Placeholder("VelriVan.co_newfeature_err")
-End Module
 End Namespace
 
 Namespace NORTENIXCommonApp
@@ -61,6 +46,36 @@ End Module
 End Namespace
 
 Namespace RenveTia
+''' <summary>Hidden strings of the circle commands and of the topology builder.</summary>
+Friend Module VelriVan
+    Friend ReadOnly csVelriVan As String = GeometryTools.Placeholder("VelriVan.csVelriVan")
+    Friend ReadOnly s_circle_cap1 As String = GeometryTools.Placeholder("VelriVan.s_circle_cap1")
+    Friend ReadOnly s_circle_bar1 As String = GeometryTools.Placeholder("VelriVan.s_circle_bar1")
+    Friend ReadOnly s_circle_name As String = GeometryTools.Placeholder("VelriVan.s_circle_name")
+    Friend ReadOnly s_donut_cap1 As String = GeometryTools.Placeholder("VelriVan.s_donut_cap1")
+    Friend ReadOnly s_donut_bar1 As String = GeometryTools.Placeholder("VelriVan.s_donut_bar1")
+    Friend ReadOnly s_donut_name As String = GeometryTools.Placeholder("VelriVan.s_donut_name")
+    Friend ReadOnly s_pie_cap1 As String = GeometryTools.Placeholder("VelriVan.s_pie_cap1")
+    Friend ReadOnly s_pie_bar1 As String = GeometryTools.Placeholder("VelriVan.s_pie_bar1")
+    Friend ReadOnly s_pie_name As String = GeometryTools.Placeholder("VelriVan.s_pie_name")
+    Friend ReadOnly Editor_Toolbar As String = GeometryTools.Placeholder("VelriVan.Editor_Toolbar")
+    Friend ReadOnly co_newfeature_err As String = GeometryTools.Placeholder("VelriVan.co_newfeature_err")
+
+    ''' <summary>Hidden strings of the topology builder. pt_Separator joins a node's x and y; its placeholder's
+    ''' bracket appears in no formatted number, so two nodes never share a key.</summary>
+    Friend NotInheritable Class pub
+        Friend Shared ReadOnly mn_Parser As String = GeometryTools.Placeholder("VelriVan.pub.mn_Parser")
+        Friend Shared ReadOnly msg_percentParsed As String = GeometryTools.Placeholder("VelriVan.pub.msg_percentParsed")
+        Friend Shared ReadOnly pt_Separator As String = GeometryTools.Placeholder("VelriVan.pub.pt_Separator")
+        Friend Shared ReadOnly msg_TopologyError As String = GeometryTools.Placeholder("VelriVan.pub.msg_TopologyError")
+        Friend Shared ReadOnly mn_deleteDangles As String = GeometryTools.Placeholder("VelriVan.pub.mn_deleteDangles")
+        Friend Shared ReadOnly mn_createPolygons As String = GeometryTools.Placeholder("VelriVan.pub.mn_createPolygons")
+        Friend Shared ReadOnly mn_encloseList As String = GeometryTools.Placeholder("VelriVan.pub.mn_encloseList")
+        Friend Shared ReadOnly mn_reconstruct_each_ring As String = GeometryTools.Placeholder("VelriVan.pub.mn_reconstruct_each_ring")
+        Friend Shared ReadOnly mn_findInnerRings As String = GeometryTools.Placeholder("VelriVan.pub.mn_findInnerRings")
+    End Class
+End Module
+
 ''' <summary>Hidden strings looked up by dotted key.</summary>
 Friend Module LocalizedText
     Friend Function c1(ByVal key As String) As String

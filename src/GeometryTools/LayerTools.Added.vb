@@ -1,6 +1,7 @@
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Editor
 Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
 
 Namespace GeometryTools
 Partial Module LayerTools
@@ -20,6 +21,25 @@ Partial Module LayerTools
         Dim pCursor As ICursor = Nothing
         pSelection.Search(Nothing, False, pCursor)
         Return CType(pCursor, IFeatureCursor)
+    End Function
+
+    ''' <summary>
+    ''' The OID of the first feature of the class whose shape contains the point (given in the class's spatial
+    ''' reference), or -1 when none does. The last argument, a hidden string, is not read.
+    ''' </summary>
+    Public Function GetPolygonGeometryPoint(ByVal pPoint As IPoint, ByVal pFeatureClass As IFeatureClass, ByVal pSpatialReference As ISpatialReference, ByVal sHidden As String) As Integer
+        Dim pCursor As IFeatureCursor = pFeatureClass.Search(Nothing, False)
+        Try
+            Dim pFeature As IFeature = pCursor.NextFeature
+            Do While Not pFeature Is Nothing
+                Dim pRelOp As IRelationalOperator = pFeature.Shape
+                If Not pRelOp Is Nothing AndAlso pRelOp.Contains(pPoint) Then Return pFeature.OID
+                pFeature = pCursor.NextFeature
+            Loop
+            Return -1
+        Finally
+            ComHelper.ET_ReleaseObject(pCursor)
+        End Try
     End Function
 End Module
 End Namespace

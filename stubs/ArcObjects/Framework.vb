@@ -14,17 +14,6 @@ Namespace ESRI.ArcGIS.Framework
         Function FindExtensionByCLSID(extensionCLSID As UID) As Object
     End Interface
 
-    Public Interface IStepProgressor
-        Property MinRange As Integer
-        Property MaxRange As Integer
-        Property StepValue As Integer
-        Property Position As Integer
-        Property Message As String
-        Sub [Step]()
-        Sub Show()
-        Sub Hide()
-    End Interface
-
     Public Interface IStatusBar
         Property Message(pane As Integer) As String
         ReadOnly Property ProgressBar As IStepProgressor
