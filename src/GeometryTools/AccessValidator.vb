@@ -15,6 +15,18 @@ Friend Module AccessValidator
     Friend Function IsRegistered(ByVal sKey As Object) As Boolean
         Return LookupTables.IsValidRegistration(TryCast(sKey, String))
     End Function
+
+    Friend Function GetLicenseInfo() As String
+        Return GetRegistrationKey()
+    End Function
+
+    Friend Function ET_OnlyPerEdit() As String
+        Return GetRegistrationKey()
+    End Function
+
+    Friend Function ET_Basic(ByVal sKey As Object) As Boolean
+        Return IsRegistered(sKey)
+    End Function
 End Module
 
 ''' <summary>A table of hidden strings looked up by key: each key gives its placeholder.</summary>

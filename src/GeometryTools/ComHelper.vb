@@ -1,3 +1,5 @@
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Framework
 
@@ -76,5 +78,70 @@ Friend Module ComHelper
             CType(o, IDisposable).Dispose()
         End If
     End Sub
+
+    ''' <summary>
+    ''' True when both are the same system. Otherwise bProject tells whether one can be projected into the
+    ''' other (both known systems).
+    ''' </summary>
+    Friend Function ET_CheckSpatialReference(ByVal pSR1 As ISpatialReference, ByVal pSR2 As ISpatialReference, ByRef bProject As Boolean) As Boolean
+        bProject = False
+        If pSR1 Is Nothing OrElse pSR2 Is Nothing Then Return pSR1 Is pSR2
+        If pSR1.FactoryCode = pSR2.FactoryCode AndAlso pSR1.Name = pSR2.Name Then Return True
+        bProject = Not (TypeOf pSR1 Is IUnknownCoordinateSystem OrElse TypeOf pSR2 Is IUnknownCoordinateSystem)
+        Return False
+    End Function
+
+    ''' <summary>Compares two systems; bSame tells whether they are the same. The result says the comparison ran.</summary>
+    Friend Function frs_CompareSpatialReframes(ByVal pSR1 As ISpatialReference, ByVal pSR2 As ISpatialReference, ByRef bSame As Boolean) As Boolean
+        Dim bProject As Boolean
+        bSame = ET_CheckSpatialReference(pSR1, pSR2, bProject)
+        Return True
+    End Function
+
+    ''' <summary>The XY resolution of the class: a ten-thousandth of a unit, or 1e-9 degrees on a geographic system.</summary>
+    Friend Function ET_GetResolution(ByVal pFeatureClass As IFeatureClass) As Double
+        Return If(TypeOf CType(pFeatureClass, IGeoDataset).SpatialReference Is IGeographicCoordinateSystem, 0.000000001, 0.0001)
+    End Function
+
+    ''' <summary>The XY tolerance of the class: ten times its resolution.</summary>
+    Friend Function ET_GetTolerance(ByVal pFeatureClass As IFeatureClass) As Double
+        Return 10 * ET_GetResolution(pFeatureClass)
+    End Function
+
+    Friend Function GetTolerance(ByVal pFeatureClass As IFeatureClass) As Double
+        Return ET_GetTolerance(pFeatureClass)
+    End Function
+
+    Friend Function ET_XyTolerance(ByVal pFeatureClass As IFeatureClass) As Double
+        Return ET_GetTolerance(pFeatureClass)
+    End Function
+
+    ''' <summary>The number of decimals a resolution or tolerance implies: 0.001 gives 3.</summary>
+    Friend Function ET_GetPrecision(ByVal dValue As Double) As Integer
+        If dValue <= 0 OrElse dValue >= 1 Then Return 0
+        Return CInt(Math.Ceiling(-Math.Log10(dValue) - 0.000000001))
+    End Function
+
+    Friend Function ET_GetDecimals(ByVal dValue As Double) As Integer
+        Return ET_GetPrecision(dValue)
+    End Function
+
+    Friend Function GetPrecision(ByVal dValue As Double) As Integer
+        Return ET_GetPrecision(dValue)
+    End Function
+
+    ''' <summary>The Z domain of a class with Z values; False for a class without them.</summary>
+    Friend Function ET_GetZDomain(ByVal pFeatureClass As IFeatureClass, ByRef dMin As Double, ByRef dMax As Double) As Boolean
+        dMin = -100000
+        dMax = 900719825474.099
+        Return LayerTools.ET_HasZ(pFeatureClass)
+    End Function
+
+    ''' <summary>The M domain of a class with M values; False for a class without them.</summary>
+    Friend Function ET_GetMDomain(ByVal pFeatureClass As IFeatureClass, ByRef dMin As Double, ByRef dMax As Double) As Boolean
+        dMin = -100000
+        dMax = 900719825474.099
+        Return LayerTools.ET_HasM(pFeatureClass)
+    End Function
 End Module
 End Namespace

@@ -1,3 +1,4 @@
+Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 
 Namespace GeometryTools
@@ -52,6 +53,110 @@ Partial Module GeometryFunctions
             ET_PgCompString = ""
         End Try
 
+    End Function
+
+    ''' <summary>A copy of a closed line without its closing vertex, so that its ends no longer meet.</summary>
+    Public Function ET_OpenCurve(ByVal pCurve As IPolycurve2) As IPolycurve2
+        Dim pPoints As IPointCollection = New Polyline
+        Dim pSource As IPointCollection = pCurve
+        For i As Integer = 0 To pSource.PointCount - 2
+            pPoints.AddPoint(pSource.Point(i))
+        Next
+        CType(pPoints, IGeometry).SpatialReference = pCurve.SpatialReference
+        Return CType(pPoints, IPolycurve2)
+    End Function
+
+    ''' <summary>True when the point's Z (bZ) or M is a number.</summary>
+    Public Function ET_HasValidZM(ByVal pPoint As IPoint, ByVal bZ As Boolean) As Boolean
+        Return Not Double.IsNaN(If(bZ, pPoint.Z, pPoint.M))
+    End Function
+
+    Private Function ET_SamePoint(ByVal p1 As IPoint, ByVal p2 As IPoint) As Boolean
+        Return Math.Abs(p1.X - p2.X) < 0.000001 AndAlso Math.Abs(p1.Y - p2.Y) < 0.000001
+    End Function
+
+    ''' <summary>Turns the lines in place so that the first ends where the second starts; False when they share no end.</summary>
+    Public Function ET_OrientPolylines(ByVal pPolyline1 As IPolyline, ByVal pPolyline2 As IPolyline) As Boolean
+        If ET_SamePoint(pPolyline1.ToPoint, pPolyline2.FromPoint) Then Return True
+        If ET_SamePoint(pPolyline1.ToPoint, pPolyline2.ToPoint) Then
+            pPolyline2.ReverseOrientation()
+        ElseIf ET_SamePoint(pPolyline1.FromPoint, pPolyline2.FromPoint) Then
+            pPolyline1.ReverseOrientation()
+        ElseIf ET_SamePoint(pPolyline1.FromPoint, pPolyline2.ToPoint) Then
+            pPolyline1.ReverseOrientation()
+            pPolyline2.ReverseOrientation()
+        Else
+            Return False
+        End If
+        Return True
+    End Function
+
+    ''' <summary>One line: the first, then the second from its second vertex on.</summary>
+    Public Function ET_MergePolylines(ByVal pPolyline1 As IPolyline, ByVal pPolyline2 As IPolyline) As IPolyline
+        Dim pPoints As IPointCollection = New Polyline
+        pPoints.AddPointCollection(pPolyline1)
+        Dim pSecond As IPointCollection = pPolyline2
+        For i As Integer = If(ET_SamePoint(pPolyline1.ToPoint, pPolyline2.FromPoint), 1, 0) To pSecond.PointCount - 1
+            pPoints.AddPoint(pSecond.Point(i))
+        Next
+        CType(pPoints, IGeometry).SpatialReference = pPolyline1.SpatialReference
+        Return CType(pPoints, IPolyline)
+    End Function
+
+    ''' <summary>A vertex of the closed line where an end of another feature of the class lies; Nothing when none does.</summary>
+    Public Function ET_FindRingSplitPoint(ByVal pRing As IPolyline, ByVal pFeatureClass As IFeatureClass, ByVal lOID As Integer) As IPoint
+        Dim pVertices As IPointCollection = pRing
+        Dim pCursor As IFeatureCursor = LayerTools.ET_GetSearchCursor(pRing, pFeatureClass, pRing.SpatialReference, "", "")
+        Dim pFeature As IFeature = pCursor.NextFeature()
+        Do While pFeature IsNot Nothing
+            Dim pOther As IPolyline = TryCast(pFeature.Shape, IPolyline)
+            If pFeature.OID <> lOID AndAlso pOther IsNot Nothing Then
+                For i As Integer = 0 To pVertices.PointCount - 1
+                    If ET_SamePoint(pVertices.Point(i), pOther.FromPoint) OrElse ET_SamePoint(pVertices.Point(i), pOther.ToPoint) Then Return pVertices.Point(i)
+                Next
+            End If
+            pFeature = pCursor.NextFeature()
+        Loop
+        Return Nothing
+    End Function
+
+    ''' <summary>The closed line restarted at its vertex at pPoint; Nothing when no vertex is there.</summary>
+    Public Function ET_ReorderRing(ByVal pRing As IPolyline, ByVal pPoint As IPoint) As IPolyline
+        Dim pSource As IPointCollection = pRing
+        Dim iCount As Integer = pSource.PointCount - 1
+        For iStart As Integer = 0 To iCount - 1
+            If ET_SamePoint(pSource.Point(iStart), pPoint) Then
+                Dim pPoints As IPointCollection = New Polyline
+                For i As Integer = 0 To iCount
+                    pPoints.AddPoint(pSource.Point((iStart + i) Mod iCount))
+                Next
+                CType(pPoints, IGeometry).SpatialReference = pRing.SpatialReference
+                Return CType(pPoints, IPolyline)
+            End If
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>A copy of the polygon whose rings start at a vertex inserted in the middle of their first segment, so no corner is a ring's end.</summary>
+    Public Function ET_ReorderSegInsertVertex(ByVal pCurve As IPolycurve2) As IPolygon
+        Dim pResult As IGeometryCollection = New Polygon
+        Dim pRings As IGeometryCollection = pCurve
+        For r As Integer = 0 To pRings.GeometryCount - 1
+            Dim pSource As IPointCollection = pRings.Geometry(r)
+            Dim iCount As Integer = pSource.PointCount - 1
+            Dim pRing As IPointCollection = New Ring
+            Dim pMid As IPoint = New ESRI.ArcGIS.Geometry.Point
+            pMid.PutCoords((pSource.Point(0).X + pSource.Point(1).X) / 2, (pSource.Point(0).Y + pSource.Point(1).Y) / 2)
+            pRing.AddPoint(pMid)
+            For i As Integer = 1 To iCount
+                pRing.AddPoint(pSource.Point(i))
+            Next
+            pRing.AddPoint(pSource.Point(0))
+            pRing.AddPoint(pMid)
+            pResult.AddGeometry(pRing)
+        Next
+        CType(pResult, IGeometry).SpatialReference = pCurve.SpatialReference
+        Return CType(pResult, IPolygon)
     End Function
 
 End Module

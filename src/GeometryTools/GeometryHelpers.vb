@@ -1,3 +1,4 @@
+Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geometry
 
 Namespace GeometryTools
@@ -13,6 +14,80 @@ Friend Module GeometryHelpers
         Dim pArea As IArea = pGeometry
         If bInside Then Return pArea.LabelPoint
         Return pArea.Centroid
+    End Function
+
+    ''' <summary>The direction from the first point to the second, in degrees counter-clockwise from east (0 to 360).</summary>
+    Public Function ET_GetAngle(ByVal pFrom As IPoint, ByVal pTo As IPoint) As Double
+        Dim dAngle As Double = Math.Atan2(pTo.Y - pFrom.Y, pTo.X - pFrom.X) * 180 / Math.PI
+        Return If(dAngle < 0, dAngle + 360, dAngle)
+    End Function
+
+    ''' <summary>How far along the line its point nearest to pPoint lies: a fraction with bAsRatio. sCaller only names the caller.</summary>
+    Public Function ET_GetSegmentPartFromPoint(ByVal pPolyline As IPolyline, ByVal pPoint As IPoint, ByVal eExtension As esriSegmentExtension, ByVal bAsRatio As Boolean, ByVal sCaller As String) As Double
+        Dim pOut As IPoint = New ESRI.ArcGIS.Geometry.Point
+        Dim dAlong, dFrom As Double
+        Dim bRight As Boolean
+        pPolyline.QueryPointAndDistance(eExtension, pPoint, bAsRatio, pOut, dAlong, dFrom, bRight)
+        Return dAlong
+    End Function
+
+    Public Function ETQueryPointandDistance(ByVal pPolyline As IPolyline, ByVal pPoint As IPoint, ByVal eExtension As esriSegmentExtension, ByVal bAsRatio As Boolean, ByVal sCaller As String) As Double
+        Return ET_GetSegmentPartFromPoint(pPolyline, pPoint, eExtension, bAsRatio, sCaller)
+    End Function
+
+    ''' <summary>The start and end points of the line as vertices at positions 0 and 1.</summary>
+    Public Function ET_GetStartEndPoints(ByVal pPolyline As IPolyline, ByVal bWithZ As Boolean) As RenveTia.etVertex()
+        Dim pStart As IPoint = pPolyline.FromPoint, pEnd As IPoint = pPolyline.ToPoint
+        Return New RenveTia.etVertex() {New RenveTia.etVertex(pStart.X, pStart.Y, If(bWithZ, pStart.Z, 0), 0) With {.Pos = 0}, _
+                                        New RenveTia.etVertex(pEnd.X, pEnd.Y, If(bWithZ, pEnd.Z, 0), 0) With {.Pos = 1}}
+    End Function
+
+    ''' <summary>Each part of a polyline or polygon as a geometry of its own kind.</summary>
+    Public Function ET_GetGeometryParts(ByVal pGeometry As IGeometry) As IGeometryCollection
+        Dim pParts As IGeometryCollection = New GeometryBag
+        Dim pSource As IGeometryCollection = pGeometry
+        For i As Integer = 0 To pSource.GeometryCount - 1
+            Dim pPart As IGeometryCollection
+            If pGeometry.GeometryType = esriGeometryType.esriGeometryPolygon Then pPart = New Polygon Else pPart = New Polyline
+            pPart.AddGeometry(CType(CType(pSource.Geometry(i), IClone).Clone(), IGeometry))
+            CType(pPart, IGeometry).SpatialReference = pGeometry.SpatialReference
+            pParts.AddGeometry(pPart)
+        Next
+        Return pParts
+    End Function
+
+    ''' <summary>Copies of the paths of a polyline.</summary>
+    Public Function ET_GetPolylineParts(ByVal pCurve As IPolycurve2) As IGeometryCollection
+        Dim pParts As IGeometryCollection = New GeometryBag
+        Dim pSource As IGeometryCollection = pCurve
+        For i As Integer = 0 To pSource.GeometryCount - 1
+            pParts.AddGeometry(CType(CType(pSource.Geometry(i), IClone).Clone(), IGeometry))
+        Next
+        Return pParts
+    End Function
+
+    ''' <summary>Copies of the rings of a polygon.</summary>
+    Public Function ET_GetPolygonParts(ByVal pCurve As IPolycurve2) As IGeometryCollection
+        Return ET_GetPolylineParts(pCurve)
+    End Function
+
+    ''' <summary>The polygon through the points, made simple; Nothing when they enclose no area.</summary>
+    Public Function ET_CreatePolygon(ByVal pPoints As IPointCollection) As IPolygon
+        Dim dArea As Double
+        Return ET_CreatePolygonFromPoints(pPoints, dArea)
+    End Function
+
+    ''' <summary>The polygon through the points and its area; Nothing when they enclose no area.</summary>
+    Public Function ET_CreatePolygonFromPoints(ByVal pPoints As IPointCollection, ByRef dArea As Double) As IPolygon
+        If pPoints Is Nothing OrElse pPoints.PointCount < 3 Then Return Nothing
+        Dim pPolygon As IPointCollection = New Polygon
+        For i As Integer = 0 To pPoints.PointCount - 1
+            pPolygon.AddPoint(pPoints.Point(i))
+        Next
+        CType(pPolygon, ITopologicalOperator).Simplify()
+        dArea = CType(pPolygon, IArea).Area
+        If CType(pPolygon, IGeometry).IsEmpty OrElse dArea = 0 Then Return Nothing
+        Return CType(pPolygon, IPolygon)
     End Function
 End Module
 End Namespace

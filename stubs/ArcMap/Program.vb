@@ -20,7 +20,8 @@ Namespace ArcMapHost
             Next
             Dim bars As CommandBars = CType(app.Document.CommandBars, CommandBars)
             Dim plugin As Assembly = GetType(RenveTia.ETGRMenu).Assembly
-            For Each t As Type In RegisteredBars(plugin)
+            Dim commandClasses As New List(Of Type)
+            For Each t As Type In Register(plugin, commandClasses)
                 Dim definition As BaseCommandBarDef = CType(Activator.CreateInstance(t), BaseCommandBarDef)
                 Dim kind As esriCmdBarType = If(TypeOf definition Is BaseMenu, esriCmdBarType.esriCmdBarTypeMenu, esriCmdBarType.esriCmdBarTypeToolbar)
                 Dim bar As CommandBar = bars.AddBar(New CommandBar(definition.Name, definition.Caption, kind, app, ComClasses.Names(t)(0), definition))
@@ -30,25 +31,33 @@ Namespace ArcMapHost
                 Next
                 PrintBar(bar)
             Next
+            ' The commands that no bar holds are listed as the host's Customize dialog lists its categories.
+            Dim others As CommandBar = bars.AddBar(New CommandBar("Customize", "Commands", esriCmdBarType.esriCmdBarTypeMenu, app))
+            For Each t As Type In commandClasses
+                Dim id As String = ComClasses.Names(t)(0)
+                If bars.Find(New UID With {.Value = id}) Is Nothing Then others.Add(New UID With {.Value = id})
+            Next
+            PrintBar(others)
             Return RunActions(app, Console.In)
         End Function
 
-        ''' <summary>Calls each class's ComRegisterFunction as registration does; the classes that register a command bar are the bars.</summary>
-        Private Function RegisteredBars(plugin As Assembly) As List(Of Type)
+        ''' <summary>Calls each class's ComRegisterFunction as registration does; the classes that register a command bar are the bars, those that register a command the commands.</summary>
+        Private Function Register(plugin As Assembly, commandClasses As List(Of Type)) As List(Of Type)
             Dim result As New List(Of Type)
             For Each t As Type In plugin.GetTypes().OrderBy(Function(x) x.FullName)
                 For Each m As MethodInfo In t.GetMethods(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
                     If m.GetCustomAttributes(GetType(ComRegisterFunctionAttribute), False).Length = 0 Then Continue For
-                    Dim before As Integer = MxCommandBars.Category.Keys.Count
+                    Dim bars As Integer = MxCommandBars.Category.Registrations, commands As Integer = MxCommands.Category.Registrations
                     m.Invoke(Nothing, New Object() {t})
-                    If MxCommandBars.Category.Keys.Count > before AndAlso GetType(BaseCommandBarDef).IsAssignableFrom(t) Then result.Add(t)
+                    If MxCommandBars.Category.Registrations > bars AndAlso GetType(BaseCommandBarDef).IsAssignableFrom(t) Then result.Add(t)
+                    If MxCommands.Category.Registrations > commands AndAlso GetType(ICommand).IsAssignableFrom(t) Then commandClasses.Add(t)
                 Next
             Next
             Return result
         End Function
 
         Private Sub PrintBar(bar As CommandBar)
-            Console.WriteLine("{0} '{1}' ({2})", If(bar.BarType = esriCmdBarType.esriCmdBarTypeMenu, "menu", "toolbar"), bar.Caption, bar.Name)
+            Console.WriteLine("{0} '{1}' ({2})", If(bar.Name = "Customize", "commands", If(bar.BarType = esriCmdBarType.esriCmdBarTypeMenu, "menu", "toolbar")), bar.Caption, bar.Name)
             For Each item As CommandItem In bar.Items
                 Dim command As ICommand = TryCast(item.Command, ICommand)
                 Dim sep As String = If(item.Group, "| ", "")

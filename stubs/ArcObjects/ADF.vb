@@ -12,7 +12,11 @@ Namespace ESRI.ArcGIS.ADF.CATIDs
                 Return m_keys
             End Get
         End Property
+        ''' <summary>How many registrations were made, repeated keys included.</summary>
+        Public Property Registrations As Integer
+
         Public Sub Register(key As String)
+            Registrations += 1
             If Not m_keys.Contains(key) Then m_keys.Add(key)
         End Sub
         Public Sub Unregister(key As String)

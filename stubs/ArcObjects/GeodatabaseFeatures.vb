@@ -232,14 +232,20 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Function
 
         ''' <summary>Stores a buffer's values as a new row and returns its OID.</summary>
-        Friend Function InsertRow(buffer As IFeatureBuffer) As Integer
-            Dim f As New Feature(Me, m_nextOid, m_fields.FieldCount)
-            m_nextOid += 1
+        Friend Function InsertRow(buffer As IFeatureBuffer, Optional oid As Integer = -1) As Integer
+            If oid < 0 Then oid = ReserveOid()
+            Dim f As New Feature(Me, oid, m_fields.FieldCount)
             For i As Integer = 0 To m_fields.FieldCount - 1
                 If i <> 0 Then f.Value(i) = buffer.Value(i)
             Next
             f.Store()
             Return f.OID
+        End Function
+
+        ''' <summary>The OID the next new row gets.</summary>
+        Friend Function ReserveOid() As Integer
+            m_nextOid += 1
+            Return m_nextOid - 1
         End Function
 
         Public Function GetFeature(oid As Integer) As IFeature Implements IFeatureClass.GetFeature
@@ -454,19 +460,19 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Public Function InsertFeature(buffer As IFeatureBuffer) As Object Implements IFeatureCursor.InsertFeature
             If Not m_buffering Then Return m_class.InsertRow(buffer)
-            Dim copy As New Feature(m_class, -1, m_class.Fields.FieldCount)
+            Dim copy As New Feature(m_class, m_class.ReserveOid(), m_class.Fields.FieldCount)
             For i As Integer = 1 To m_class.Fields.FieldCount - 1
                 copy.Value(i) = buffer.Value(i)
             Next
             copy.Shape = buffer.Shape
             m_pending.Add(copy.Copy())
-            Return -1
+            Return copy.OID
         End Function
 
         ''' <summary>Writes the buffered inserts.</summary>
         Public Sub Flush() Implements IFeatureCursor.Flush
             For Each f As Feature In m_pending
-                m_class.InsertRow(f)
+                m_class.InsertRow(f, f.OID)
             Next
             m_pending.Clear()
         End Sub
