@@ -27,6 +27,16 @@ Friend Module AccessValidator
     Friend Function ET_Basic(ByVal sKey As Object) As Boolean
         Return IsRegistered(sKey)
     End Function
+
+    ''' <summary>The editor of the host application.</summary>
+    Friend Function ET_GetEditor() As ESRI.ArcGIS.Editor.IEditor
+        Return EditorAccess.ETGetEditor()
+    End Function
+
+    ''' <summary>True while the editor runs an edit session.</summary>
+    Friend Function ET_CheckEditing(ByVal pEditor As ESRI.ArcGIS.Editor.IEditor) As Boolean
+        Return pEditor IsNot Nothing AndAlso pEditor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing
+    End Function
 End Module
 
 ''' <summary>A table of hidden strings looked up by key: each key gives its placeholder.</summary>

@@ -143,5 +143,10 @@ Friend Module ComHelper
         dMax = 900719825474.099
         Return LayerTools.ET_HasM(pFeatureClass)
     End Function
+
+    ''' <summary>The bearing of the line: degrees clockwise from north.</summary>
+    Friend Function ET_LineGetAngle(ByVal pLine As ILine) As Double
+        Return CogoTools.ET_LineGetAngle2(pLine)
+    End Function
 End Module
 End Namespace

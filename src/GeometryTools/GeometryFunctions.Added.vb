@@ -1,3 +1,4 @@
+Imports RenveTia
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 
@@ -157,6 +158,68 @@ Partial Module GeometryFunctions
         Next
         CType(pResult, IGeometry).SpatialReference = pCurve.SpatialReference
         Return CType(pResult, IPolygon)
+    End Function
+
+    ''' <summary>True when the point's M is no usable measure: not a number, or negative.</summary>
+    Public Function ET_IsNegative_M(ByVal pPoint As IPoint, ByVal bZeroToo As Boolean) As Boolean
+        Return Double.IsNaN(pPoint.M) OrElse pPoint.M < 0 OrElse (bZeroToo AndAlso pPoint.M = 0)
+    End Function
+
+    ''' <summary>
+    ''' The weights of the n + 1 control points at parameter dT of a clamped uniform B-spline of order
+    ''' degF (knots 0 … n - degF + 2), by the Cox-de Boor recursion.
+    ''' </summary>
+    Public Function ET_B_SplineArray(ByVal n As Integer, ByVal dT As Double, ByVal degF As Integer) As Double()
+        Dim iKnots As Integer = n + degF
+        Dim knots(iKnots) As Double
+        For j As Integer = 0 To iKnots
+            knots(j) = Math.Min(Math.Max(j - degF + 1, 0), n - degF + 2)
+        Next
+        Dim N1(iKnots - 1) As Double
+        For j As Integer = 0 To iKnots - 1
+            If (dT >= knots(j) AndAlso dT < knots(j + 1)) OrElse (dT = knots(iKnots) AndAlso j = n AndAlso knots(j) < knots(j + 1)) Then N1(j) = 1
+        Next
+        For k As Integer = 2 To degF
+            Dim Nk(iKnots - k) As Double
+            For j As Integer = 0 To iKnots - k
+                Dim dA As Double = If(knots(j + k - 1) = knots(j), 0, (dT - knots(j)) / (knots(j + k - 1) - knots(j)) * N1(j))
+                Dim dB As Double = If(knots(j + k) = knots(j + 1), 0, (knots(j + k) - dT) / (knots(j + k) - knots(j + 1)) * N1(j + 1))
+                Nk(j) = dA + dB
+            Next
+            N1 = Nk
+        Next
+        ReDim Preserve N1(n)
+        Return N1
+    End Function
+
+    ''' <summary>
+    ''' The second-derivative terms of a spline under tension vz through the np points, at nodes spaced
+    ''' evenly over 0 to 1, with zero at both ends (ET_T_Spline evaluates the curve from them).
+    ''' </summary>
+    Public Function ET_ComputeDk(ByVal Pi() As ETPoint, ByVal np As Integer, ByVal vz As Double) As ETPoint()
+        Dim n As Integer = np - 1
+        Dim Dk(n) As ETPoint
+        For i As Integer = 0 To n
+            Dk(i) = New ETPoint(0, 0)
+        Next
+        If n < 2 Then Return Dk
+        Dim dH As Double = 1 / n
+        Dim dAlpha As Double = 1 / dH - vz / Math.Sinh(vz * dH)
+        Dim dBeta As Double = vz * Math.Cosh(vz * dH) / Math.Sinh(vz * dH) - 1 / dH
+        Dim a(n - 1), b(n - 1), c(n - 1) As Double
+        Dim ff(n - 1) As ETPoint
+        Dim s(n - 1) As ETPoint
+        For i As Integer = 1 To n - 1
+            a(i) = dAlpha
+            b(i) = 2 * dBeta
+            c(i) = dAlpha
+            ff(i) = New ETPoint(vz * vz * (Pi(i + 1).X - 2 * Pi(i).X + Pi(i - 1).X) / dH, vz * vz * (Pi(i + 1).Y - 2 * Pi(i).Y + Pi(i - 1).Y) / dH)
+        Next
+        ET_TriDiag(a, b, c, ff, s, n - 1)
+        For i As Integer = 1 To n - 1
+            If s(i) IsNot Nothing Then Dk(i) = s(i)
+        Next
+        Return Dk
     End Function
 
 End Module

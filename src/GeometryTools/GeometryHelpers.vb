@@ -89,5 +89,9 @@ Friend Module GeometryHelpers
         If CType(pPolygon, IGeometry).IsEmpty OrElse dArea = 0 Then Return Nothing
         Return CType(pPolygon, IPolygon)
     End Function
+
+    Public Function ET_PointDNM_Ratio(ByVal pPolyline As IPolyline, ByVal pPoint As IPoint, ByVal eExtension As esriSegmentExtension, ByVal bAsRatio As Boolean, ByVal sCaller As String) As Double
+        Return ET_GetSegmentPartFromPoint(pPolyline, pPoint, eExtension, bAsRatio, sCaller)
+    End Function
 End Module
 End Namespace

@@ -108,5 +108,13 @@ Partial Module LayerTools
         sName = pWorkspace.PathName
         Return pWorkspace
     End Function
+
+    Friend Function ET_LayerHasZAware(ByVal pFeatureClass As IFeatureClass) As Boolean
+        Return ET_HasZ(pFeatureClass)
+    End Function
+
+    Friend Function ET_LayerHasVertices(ByVal pFeatureClass As IFeatureClass) As Boolean
+        Return ET_HasM(pFeatureClass)
+    End Function
 End Module
 End Namespace

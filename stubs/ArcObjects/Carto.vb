@@ -121,8 +121,9 @@ Namespace ESRI.ArcGIS.Carto
         Event ItemAdded As ItemEventHandler
     End Interface
 
-    ''' <summary>The map: its layers, spatial reference, selection and view. Refresh raises AfterDraw once per phase.</summary>
+    ''' <summary>The map: its layers, graphics, spatial reference, selection and view. Refresh raises AfterDraw once per phase.</summary>
     Public Class Map
+        Inherits GraphicsLayer
         Implements IMap, IActiveView, IActiveViewEvents_Event
         Private ReadOnly m_layers As New List(Of ILayer)
         Private ReadOnly m_display As New ScreenDisplay()

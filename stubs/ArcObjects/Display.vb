@@ -127,6 +127,8 @@ Namespace ESRI.ArcGIS.Display
 
     Public Interface IAppDisplay
         Inherits IScreenDisplay
+        Property ActiveCache As Short
+        Sub DrawMultipoint(geometry As IGeometry)
     End Interface
 
     ''' <summary>The screen: a transformation and a no-op renderer that keeps what it was asked to draw.</summary>
@@ -178,6 +180,10 @@ Namespace ESRI.ArcGIS.Display
         Public Sub DrawPolygon(geometry As IGeometry) Implements IDisplay.DrawPolygon
             m_drawn.Add(geometry)
         End Sub
+        Public Sub DrawMultipoint(geometry As IGeometry) Implements IAppDisplay.DrawMultipoint
+            m_drawn.Add(geometry)
+        End Sub
+        Public Property ActiveCache As Short Implements IAppDisplay.ActiveCache
         Public Sub Invalidate(rect As IEnvelope, [erase] As Boolean, cacheIndex As Short) Implements IScreenDisplay.Invalidate
         End Sub
         Public Sub UpdateWindow() Implements IScreenDisplay.UpdateWindow

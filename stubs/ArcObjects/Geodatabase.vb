@@ -107,6 +107,15 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IFieldEdit
         Inherits IField
+        Shadows Property Name As String
+        Shadows Property AliasName As String
+        Shadows Property Type As esriFieldType
+        Shadows Property Length As Integer
+        Shadows Property Editable As Boolean
+        Shadows Property IsNullable As Boolean
+        Property Precision As Integer
+        Property Scale As Integer
+        Property DefaultValue As Object
         WriteOnly Property Name_2 As String
         WriteOnly Property AliasName_2 As String
         WriteOnly Property Type_2 As esriFieldType
@@ -126,35 +135,56 @@ Namespace ESRI.ArcGIS.Geodatabase
         Private m_nullable As Boolean = True
         Private m_geometryDef As IGeometryDef
 
-        Public ReadOnly Property Name As String Implements IField.Name
+        Public Property Name As String Implements IField.Name, IFieldEdit.Name
             Get
                 Return m_name
             End Get
+            Set(value As String)
+                m_name = value
+            End Set
         End Property
-        Public ReadOnly Property AliasName As String Implements IField.AliasName
+        Public Property AliasName As String Implements IField.AliasName, IFieldEdit.AliasName
             Get
                 Return If(m_alias, m_name)
             End Get
+            Set(value As String)
+                m_alias = value
+            End Set
         End Property
-        Public ReadOnly Property Type As esriFieldType Implements IField.Type
+        Public Property Precision As Integer Implements IFieldEdit.Precision
+        Public Property Scale As Integer Implements IFieldEdit.Scale
+        Public Property DefaultValue As Object Implements IFieldEdit.DefaultValue
+        Public Property Type As esriFieldType Implements IField.Type, IFieldEdit.Type
             Get
                 Return m_type
             End Get
+            Set(value As esriFieldType)
+                m_type = value
+            End Set
         End Property
-        Public ReadOnly Property Length As Integer Implements IField.Length
+        Public Property Length As Integer Implements IField.Length, IFieldEdit.Length
             Get
                 Return m_length
             End Get
+            Set(value As Integer)
+                m_length = value
+            End Set
         End Property
-        Public ReadOnly Property Editable As Boolean Implements IField.Editable
+        Public Property Editable As Boolean Implements IField.Editable, IFieldEdit.Editable
             Get
                 Return m_editable AndAlso m_type <> esriFieldType.esriFieldTypeOID
             End Get
+            Set(value As Boolean)
+                m_editable = value
+            End Set
         End Property
-        Public ReadOnly Property IsNullable As Boolean Implements IField.IsNullable
+        Public Property IsNullable As Boolean Implements IField.IsNullable, IFieldEdit.IsNullable
             Get
                 Return m_nullable
             End Get
+            Set(value As Boolean)
+                m_nullable = value
+            End Set
         End Property
         Public ReadOnly Property GeometryDef As IGeometryDef Implements IField.GeometryDef
             Get
