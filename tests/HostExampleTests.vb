@@ -24,6 +24,7 @@ Public Class HostExampleTests
         Finally
             Console.SetOut(oldOut)
             Console.SetIn(oldIn)
+            Directory.Delete(dir, True)
         End Try
         Dim lines As String() = output.ToString().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
         Assert.Equal(9, lines.Count(Function(l) l.StartsWith("toolbar ") OrElse l.StartsWith("menu ")))

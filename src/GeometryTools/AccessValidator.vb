@@ -37,6 +37,66 @@ Friend Module AccessValidator
     Friend Function ET_CheckEditing(ByVal pEditor As ESRI.ArcGIS.Editor.IEditor) As Boolean
         Return pEditor IsNot Nothing AndAlso pEditor.EditState = ESRI.ArcGIS.Editor.esriEditState.esriStateEditing
     End Function
+
+    Friend Function ET_GetLicenseKey() As String
+        Return GetRegistrationKey()
+    End Function
+
+    Friend Function ET_GetLicenseInfo() As String
+        Return GetRegistrationKey()
+    End Function
+
+    Friend Function jz() As String
+        Return GetRegistrationKey()
+    End Function
+
+    Friend Function ET_GetRegCode() As String
+        Return GetRegistrationKey()
+    End Function
+
+    Friend Function getMD5() As String
+        Return GetRegistrationKey()
+    End Function
+
+    Friend Function GetGisName() As String
+        Return GetRegistrationKey()
+    End Function
+
+    Friend Function ET_SELPROT() As String
+        Return GetRegistrationKey()
+    End Function
+
+    Friend Function ET_ControlLicenseBasic(ByVal sKey As Object) As Boolean
+        Return IsRegistered(sKey)
+    End Function
+
+    Friend Function ET_fCheckLicense(ByVal sKey As Object) As Boolean
+        Return IsRegistered(sKey)
+    End Function
+
+    Friend Function kr(ByVal sKey As Object) As Boolean
+        Return IsRegistered(sKey)
+    End Function
+
+    Friend Function ET_CheckRegCode(ByVal sKey As Object) As Boolean
+        Return IsRegistered(sKey)
+    End Function
+
+    Friend Function isLicensed(ByVal sKey As Object) As Boolean
+        Return IsRegistered(sKey)
+    End Function
+
+    Friend Function ET_Is_Registered_Network(ByVal sKey As Object) As Boolean
+        Return IsRegistered(sKey)
+    End Function
+
+    Friend Function IsPrivilegedNetwork(ByVal sKey As Object) As Boolean
+        Return IsRegistered(sKey)
+    End Function
+
+    Friend Function ETTestShapeModProter(ByVal sKey As Object) As Boolean
+        Return IsRegistered(sKey)
+    End Function
 End Module
 
 ''' <summary>A table of hidden strings looked up by key: each key gives its placeholder.</summary>

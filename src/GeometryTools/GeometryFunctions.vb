@@ -657,15 +657,15 @@ Module GeometryFunctions
             End If
 
 
-            ' Returns True as soon as any single ring, taken alone as a polygon, contains the
-            ' point.
+            ' Returns True as soon as any single interior ring, taken alone as a polygon,
+            ' contains the point.
             For iI = 0 To pGeoColl.GeometryCount - 1
 
                 pPgnTM = New Polygon
                 pPgnTM.AddGeometry(pGeoColl.Geometry(iI))
 
                 pRelOp = pPgnTM
-                If pRelOp.Contains(pPoint) Then
+                If Not CType(pGeoColl.Geometry(iI), IRing).IsExterior AndAlso pRelOp.Contains(pPoint) Then
                     Return True
                 End If
 

@@ -205,6 +205,7 @@ Module ReshapeTools
 
                 pFeature = pFeatureCursor.NextFeature
             End While
+            Return True
 
         Catch
             MsgBox(Err.Description & ") Failed to Reshape Feature:  Feature OID = " & pOID & ")")

@@ -73,7 +73,7 @@ Partial Module VersionChanger
         ' Return:        N.A.
         Try
 
-            If ET_IsVersioned(pWorkspace) Then
+            If Not ET_IsVersioned(pWorkspace) Then
                 Dim mbResult As MsgBoxResult = MsgBox("Current session is not versioned!", , Nothing)
             End If
 

@@ -15,6 +15,7 @@ Namespace ESRI.ArcGIS.ArcMapUI
         ReadOnly Property ActiveView As IActiveView
         Property SearchTolerance As Double
         Property SearchTolerancePixels As Integer
+        Sub UpdateContents()
     End Interface
 
     Public Interface IDocumentEvents_Event
@@ -124,6 +125,10 @@ Namespace ESRI.ArcGIS.ArcMapUI
         End Property
 
         Public Property SearchTolerancePixels As Integer = 3 Implements IMxDocument.SearchTolerancePixels
+
+        ''' <summary>Redraws the table of contents: nothing is drawn.</summary>
+        Public Sub UpdateContents() Implements IMxDocument.UpdateContents
+        End Sub
 
         Public ReadOnly Property CommandBars As ICommandBars Implements IDocument.CommandBars
             Get

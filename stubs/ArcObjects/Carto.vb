@@ -101,6 +101,7 @@ Namespace ESRI.ArcGIS.Carto
         ReadOnly Property SelectionCount As Integer
         Sub SelectFeature(layer As ILayer, feature As IFeature)
         Sub ClearSelection()
+        ReadOnly Property Layers(uid As Object, recursive As Boolean) As IEnumLayer
     End Interface
 
     Public Interface IActiveView
@@ -163,6 +164,27 @@ Namespace ESRI.ArcGIS.Carto
             End If
             RaiseEvent ItemAdded(layer)
         End Sub
+
+        ''' <summary>The map's layers in order (the filter is not read).</summary>
+        Public ReadOnly Property Layers(uid As Object, recursive As Boolean) As IEnumLayer Implements IMap.Layers
+            Get
+                Return New EnumLayer(m_layers.ToList())
+            End Get
+        End Property
+
+        Private Class EnumLayer
+            Implements IEnumLayer
+            Private ReadOnly m_items As List(Of ILayer)
+            Private m_i As Integer
+            Public Sub New(items As List(Of ILayer))
+                m_items = items
+            End Sub
+            Public Function [Next]() As ILayer Implements IEnumLayer.Next
+                If m_i >= m_items.Count Then Return Nothing
+                m_i += 1
+                Return m_items(m_i - 1)
+            End Function
+        End Class
 
         Public Sub DeleteLayer(layer As ILayer) Implements IMap.DeleteLayer
             m_layers.Remove(layer)

@@ -167,6 +167,8 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface IRing
         Inherits ICurve
         Sub Close()
+        ''' <summary>True for a clockwise ring, the outside of an area.</summary>
+        ReadOnly Property IsExterior As Boolean
     End Interface
 
     Public Interface IPolycurve

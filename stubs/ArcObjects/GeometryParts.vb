@@ -722,6 +722,12 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
+        Public ReadOnly Property IsExterior As Boolean Implements IRing.IsExterior
+            Get
+                Return SignedArea2() < 0
+            End Get
+        End Property
+
         Public Sub Close() Implements IRing.Close
             If PointCount > 1 AndAlso Not IsClosed Then MyBase.AppendVertex(FirstVertex())
         End Sub
