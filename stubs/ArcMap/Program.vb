@@ -72,6 +72,7 @@ Namespace ArcMapHost
         ''' <summary>Reads actions, one a line: click ID, down/move/up X Y (map units), dblclick, keydown/keyup CODE, quit.</summary>
         Public Function RunActions(app As MxApplication, input As TextReader) As Integer
             Dim line As String = input.ReadLine()
+            Dim pressed As Boolean
             While line IsNot Nothing
                 Dim words As String() = line.Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
                 If words.Length > 0 Then
@@ -87,8 +88,9 @@ Namespace ArcMapHost
                                 Dim px As Integer, py As Integer
                                 HostLayers.ToPixels(app, CDbl(Val(words(1))), CDbl(Val(words(2))), px, py)
                                 If verb = "down" Then tool.OnMouseDown(1, 0, px, py)
-                                If verb = "move" Then tool.OnMouseMove(If(words.Length > 3, 1, 0), 0, px, py)
+                                If verb = "move" Then tool.OnMouseMove(If(pressed, 1, 0), 0, px, py)
                                 If verb = "up" Then tool.OnMouseUp(1, 0, px, py)
+                                pressed = (verb = "down") OrElse (pressed AndAlso verb = "move")
                             End If
                         Case "dblclick"
                             If tool IsNot Nothing Then tool.OnDblClick()
