@@ -2064,7 +2064,7 @@ NextFeature:
             Dim bRetVal As Boolean
             Dim pFeatureBuffer As IFeatureBuffer = Nothing
             Dim pFeatureBufferCursor As IFeatureCursor = Nothing
-            Dim pStartPoint As IPoint = Nothing
+            Dim pStartPoint As IPoint = New Point
             Dim pConstructCurve As IConstructCurve
             Try
                 Dim pFeature As IFeature = pFeatureCursor.NextFeature
@@ -2242,7 +2242,7 @@ GetNextFeature:
             Dim lIndex As Long
             Dim pFeatureBuffer As IFeatureBuffer = Nothing
             Dim pFeatureBufferCursor As IFeatureCursor = Nothing
-            Dim pStartPoint As IPoint = Nothing
+            Dim pStartPoint As IPoint = New Point
             Dim pTempPolyline As IPolyline
             Dim iCount As Integer
             Dim pConstructCurve As IConstructCurve
@@ -2283,7 +2283,7 @@ GetNextFeature:
                         If pTempPolyline.IsEmpty = False Then
                             pTempPolyline.SpatialReference = pMapSRef
                             pTempPolyline.Project(pInSref)
-                            pFeatureBufferCursor = pFeatureClass.Insert(True)
+                            If pFeatureBufferCursor Is Nothing Then pFeatureBufferCursor = pFeatureClass.Insert(True)
                             pFeatureBuffer = pFeatureClass.CreateFeatureBuffer
                             lCount = 98
                             bRetVal = GeometryEditTools.ET_InsertFeature(pFeatureBufferCursor, pFeatureBuffer, pFeature, pTempPolyline, Nothing)

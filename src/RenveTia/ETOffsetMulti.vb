@@ -10,9 +10,7 @@ Imports ESRI.ArcGIS.Geometry
 Imports GeometryTools
 
 Namespace RenveTia
-<Guid("39b3df71-5686-4ad1-8fbc-f65b76339bf2"), _
-ClassInterface(ClassInterfaceType.None), _
-ComClass(ETOffsetMulti.ClassId, ETOffsetMulti.InterfaceId, ETOffsetMulti.EventsId), _
+<ComClass(ETOffsetMulti.ClassId, ETOffsetMulti.InterfaceId, ETOffsetMulti.EventsId), _
 ProgId("RenveTia.ETOffsetMulti")> Public NotInheritable Class ETOffsetMulti
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool
 
@@ -35,7 +33,7 @@ ProgId("RenveTia.ETOffsetMulti")> Public NotInheritable Class ETOffsetMulti
     Private WithEvents m_pActiveViewEvents As ESRI.ArcGIS.Carto.Map
 
     ''' <summary>
-    ''' Must match the Guid attribute on the class.
+    ''' The CLSID that ComClass gives the class.
     ''' </summary>
     Public Const ClassId As String = "39b3df71-5686-4ad1-8fbc-f65b76339bf2"
     Public Const InterfaceId As String = "a2cb2011-7175-4c20-b1cf-cd470a00242a"
@@ -141,7 +139,7 @@ ProgId("RenveTia.ETOffsetMulti")> Public NotInheritable Class ETOffsetMulti
 #End Region
 
 #Region "Functions Called By Main Function"
-    Private Sub Check_Editing_Is_Off()
+    Private Sub Check_Editing_Is_Off() Handles m_pEditorEvents.OnStopEditing
         Try
             g_bEditing = LayerTools.IsEditLayer(ET_EDIT_LAYER_NAME) 'to see that user is in edit mode
         Catch
@@ -152,7 +150,7 @@ ProgId("RenveTia.ETOffsetMulti")> Public NotInheritable Class ETOffsetMulti
         End Try
     End Sub
 
-    Private Sub Check_Editing_On()
+    Private Sub Check_Editing_On() Handles m_pEditorEvents.OnStartEditing, m_pEditorEvents.OnCurrentLayerChanged
         'Purpose: Check to see that editing is on
         Try
             g_bEditing = LayerTools.IsEditLayer(ET_EDIT_LAYER_NAME) 'to see that user is in edit mode
@@ -164,7 +162,7 @@ ProgId("RenveTia.ETOffsetMulti")> Public NotInheritable Class ETOffsetMulti
     End Sub
 
     Private Sub Refresh_ActiveView _
-       (ByVal pDC As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase)
+       (ByVal pDC As ESRI.ArcGIS.Display.IDisplay, ByVal phase As ESRI.ArcGIS.Carto.esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Try
             ' strFlag is a string compared with "True". One refresh resets it, so later calls do
             ' nothing until it is set again.

@@ -289,7 +289,7 @@ Namespace ESRI.ArcGIS.Geometry
     End Interface
 
     Public Interface IConstructCurve
-        ''' <summary>Positive offsets go to the right of the curve. offsetHow: 1 mitered (default), 2 bevelled, 4 rounded.</summary>
+        ''' <summary>Positive offsets go to the right of the curve. offsetHow, as flags: 2 mitered (the default), 4 bevelled, 8 rounded; 1 simple (the offset curve always is).</summary>
         Sub ConstructOffset(inCurve As IPolycurve, offset As Double, Optional ByRef offsetHow As Object = Nothing, Optional ByRef bevelRatio As Object = Nothing)
     End Interface
 

@@ -1083,9 +1083,9 @@ Namespace ESRI.ArcGIS.Geometry
         Public Sub ConstructOffset(inCurve As IPolycurve, offset As Double, Optional ByRef offsetHow As Object = Nothing, Optional ByRef bevelRatio As Object = Nothing) Implements IConstructCurve.ConstructOffset
             Dim how As Integer = If(Geo.Given(offsetHow), CInt(offsetHow), 1)
             Dim join As NetTopologySuite.Operation.Buffer.JoinStyle = NetTopologySuite.Operation.Buffer.JoinStyle.Mitre
-            If (how And 4) <> 0 Then
+            If (how And 8) <> 0 Then
                 join = NetTopologySuite.Operation.Buffer.JoinStyle.Round
-            ElseIf (how And 2) <> 0 Then
+            ElseIf (how And 4) <> 0 Then
                 join = NetTopologySuite.Operation.Buffer.JoinStyle.Bevel
             End If
             Dim limit As Double = If(Geo.Given(bevelRatio), CDbl(bevelRatio), 5.0)
