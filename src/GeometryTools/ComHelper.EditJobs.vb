@@ -1,4 +1,5 @@
 Imports ESRI.ArcGIS.Editor
+Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 
 Namespace GeometryTools
@@ -20,6 +21,28 @@ Partial Module ComHelper
         Next
         CType(pPolyline, IGeometry).SpatialReference = CType(pPoints, IGeometry).SpatialReference
         Return CType(pPolyline, IPolyline)
+    End Function
+
+    ''' <summary>The class's XY tolerance, the distance within which its edits treat places as one.</summary>
+    Friend Function getSearchTolerance(ByVal pFeatureClass As IFeatureClass) As Double
+        Return ET_XyTolerance(pFeatureClass)
+    End Function
+
+    ''' <summary>True when the line encloses no area as it is (it is not closed), so it needs a buffer to become one.</summary>
+    Friend Function geoToBeBuffered(ByVal pPolyline As IPolyline) As Boolean
+        Return Not pPolyline.IsClosed
+    End Function
+
+    ''' <summary>A priority for display: -2 (stored as it is, no priority) shows as "NA".</summary>
+    Friend Function ET_FormatNAString(ByVal sValue As String) As String
+        If IsNumeric(sValue) AndAlso CInt(sValue) = -2 Then Return "NA"
+        Return sValue
+    End Function
+
+    ''' <summary>The reverse of ET_FormatNAString: "NA" gives -2.</summary>
+    Friend Function ET_CheckNAString(ByVal sValue As String) As String
+        If UCase(Trim(sValue)) = "NA" Then Return "-2"
+        Return sValue
     End Function
 End Module
 End Namespace

@@ -762,8 +762,8 @@ Partial Friend Module PolylineSplitter
 
             pTopoOperator1 = pSplitPolyline
 
-            ' Fixed capacity of orMax*orMax*5+1 entries, trimmed to the used count at the end; 10
-            ' features give 501 slots.
+            ' Starting capacity of orMax*orMax*5+1 entries, grown where one feature's hits need more,
+            ' trimmed to the used count at the end; 10 features start with 501 slots.
             ReDim rAr(0 To ((orMax * orMax * 5)))
 
             ''''''
@@ -784,6 +784,7 @@ Partial Friend Module PolylineSplitter
 
                 ' First looks for point crossings; each crossing point becomes one split vertex.
                 pGeometryBag = pTopoOperator1.Intersect(pPolyline, esriGeometryDimension.esriGeometry0Dimension)
+                If iRs + 2 * pGeometryBag.GeometryCount > UBound(rAr) Then ReDim Preserve rAr(iRs + 2 * pGeometryBag.GeometryCount)
 
                 ' lNums marks how far the loop got and is shown in the error message.
                 lNums = 2
@@ -812,6 +813,7 @@ Partial Friend Module PolylineSplitter
                     ' With no point crossing, looks for stretches where the lines overlap; both
                     ' ends of each shared path become split vertices.
                     pGeometryBag = pTopoOperator1.Intersect(pPolyline, esriGeometryDimension.esriGeometry1Dimension)
+                    If iRs + 2 * pGeometryBag.GeometryCount > UBound(rAr) Then ReDim Preserve rAr(iRs + 2 * pGeometryBag.GeometryCount)
 
                     If pGeometryBag.GeometryCount > 0 Then
 

@@ -459,8 +459,6 @@ Public NotInheritable Class ETDrawCircle
             Dim bAreEditing As Boolean
 
             bAreEditing = ComHelper.ET_IsEditing(m_pEditor)
-            m_pNewCircleFeedback = New NewCircleFeedback
-            m_pNewCircleFeedback.Display = m_pEditor.Display
             ' m_pLastVisitedMapPoint is the snapped point from the last OnMouseMove, so the center
             ' snaps unless a keyed center replaces it.
             m_pFixedCenterPoint = m_pLastVisitedMapPoint
@@ -486,6 +484,8 @@ Public NotInheritable Class ETDrawCircle
                     ErrorLine = 4
                 End If
             Else
+                m_pNewCircleFeedback = New NewCircleFeedback
+                m_pNewCircleFeedback.Display = m_pEditor.Display
                 m_pNewCircleFeedback.Start(m_pFixedCenterPoint)
             End If
             ErrorLine = 5

@@ -1,0 +1,33 @@
+Namespace ET
+''' <summary>Hidden captions, messages, prompts, layer names and the registry key format of the circle tool (placeholders).</summary>
+Friend Module Res_Strings
+    Friend ReadOnly ArcMapCommands_RegKey As String = GeometryTools.Placeholder("ET.Res_Strings.ArcMapCommands_RegKey")
+    Friend ReadOnly ETTool_Category As String = GeometryTools.Placeholder("ET.Res_Strings.ETTool_Category")
+    Friend ReadOnly ETDrawCircleCaption As String = GeometryTools.Placeholder("ET.Res_Strings.ETDrawCircleCaption")
+    Friend ReadOnly ETDrawCircleState As String = GeometryTools.Placeholder("ET.Res_Strings.ETDrawCircleState")
+    Friend ReadOnly ETDrawCircleTip As String = GeometryTools.Placeholder("ET.Res_Strings.ETDrawCircleTip")
+    Friend ReadOnly ETDrawCircleName As String = GeometryTools.Placeholder("ET.Res_Strings.ETDrawCircleName")
+    Friend ReadOnly ETDrawCircleMsg As String = GeometryTools.Placeholder("ET.Res_Strings.ETDrawCircleMsg")
+    Friend ReadOnly mstrYellowFC As String = GeometryTools.Placeholder("ET.Res_Strings.mstrYellowFC")
+    Friend ReadOnly mstrRedFC As String = GeometryTools.Placeholder("ET.Res_Strings.mstrRedFC")
+    Friend ReadOnly EtSetgenTitle As String = GeometryTools.Placeholder("ET.Res_Strings.EtSetgenTitle")
+    Friend ReadOnly EtSetdenTitle As String = GeometryTools.Placeholder("ET.Res_Strings.EtSetdenTitle")
+    Friend ReadOnly EtSetgenInst As String = GeometryTools.Placeholder("ET.Res_Strings.EtSetgenInst")
+    Friend ReadOnly EttxtInvalidNumber As String = GeometryTools.Placeholder("ET.Res_Strings.EttxtInvalidNumber")
+    Friend ReadOnly EtcvalidClString As String = GeometryTools.Placeholder("ET.Res_Strings.EtcvalidClString")
+    Friend ReadOnly EtdistanceStatus As String = GeometryTools.Placeholder("ET.Res_Strings.EtdistanceStatus")
+    Friend ReadOnly EtdistanceTitle As String = GeometryTools.Placeholder("ET.Res_Strings.EtdistanceTitle")
+    Friend ReadOnly EtresSegSmallMsg As String = GeometryTools.Placeholder("ET.Res_Strings.EtresSegSmallMsg")
+    Friend ReadOnly EtclickrStatus As String = GeometryTools.Placeholder("ET.Res_Strings.EtclickrStatus")
+    Friend ReadOnly EtplPriTitle As String = GeometryTools.Placeholder("ET.Res_Strings.EtplPriTitle")
+    Friend ReadOnly EtplPriPrompt As String = GeometryTools.Placeholder("ET.Res_Strings.EtplPriPrompt")
+    Friend ReadOnly EtplPriInst As String = GeometryTools.Placeholder("ET.Res_Strings.EtplPriInst")
+    Friend ReadOnly EtplActnTitle As String = GeometryTools.Placeholder("ET.Res_Strings.EtplActnTitle")
+    Friend ReadOnly EtplActnPrompt As String = GeometryTools.Placeholder("ET.Res_Strings.EtplActnPrompt")
+    Friend ReadOnly EtplActnInst As String = GeometryTools.Placeholder("ET.Res_Strings.EtplActnInst")
+    Friend ReadOnly EtnewCenterTitle As String = GeometryTools.Placeholder("ET.Res_Strings.EtnewCenterTitle")
+    Friend ReadOnly EtnewCenterPmptX As String = GeometryTools.Placeholder("ET.Res_Strings.EtnewCenterPmptX")
+    Friend ReadOnly EtnewCenterPmptY As String = GeometryTools.Placeholder("ET.Res_Strings.EtnewCenterPmptY")
+    Friend ReadOnly EtccancelCenter As String = GeometryTools.Placeholder("ET.Res_Strings.EtccancelCenter")
+End Module
+End Namespace
