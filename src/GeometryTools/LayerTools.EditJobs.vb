@@ -81,5 +81,18 @@ Partial Module LayerTools
         pFeatureClass.AddField(pField)
         Return pFeatureClass.FindField(sFieldName)
     End Function
+    Friend Function CheckModule(ByVal sKey As String) As Boolean
+        Return ETCanEdit(sKey)
+    End Function
+
+    ''' <summary>The number of features the geometry (in pSR) intersects (the hidden query text is not read).</summary>
+    Friend Function GetFeaturesCount(ByVal pGeometry As IGeometry, ByVal pFeatureClass As IFeatureClass, ByVal pSR As ISpatialReference, ByVal sHidden As String) As Integer
+        Return ET_GetFeatureCount(pGeometry, pFeatureClass, pSR, "")
+    End Function
+
+    ''' <summary>A cursor over the features the geometry intersects, shapes in pSR (the hidden texts are not read).</summary>
+    Friend Function GetFeatureCursor(ByVal pGeometry As IGeometry, ByVal pFeatureClass As IFeatureClass, ByVal pSR As ISpatialReference, ByVal sHidden As String, ByVal sMode As String) As IFeatureCursor
+        Return ET_GetSearchCursor(pGeometry, pFeatureClass, pSR, "", sMode)
+    End Function
 End Module
 End Namespace

@@ -165,7 +165,7 @@ Public NotInheritable Class ETMoveSharedNode
         End Get
     End Property
 
-    Private Sub SetEnabled()
+    Private Sub SetEnabled() Handles m_pEditorEvents.OnStartEditing, m_pEditorEvents.OnStopEditing, m_pEditorEvents.OnCurrentLayerChanged
         Try
             Me.blnEnabled = LayerTools.CheckModule(EmbeddedResources.GetString(4483))
             If Not Me.blnEnabled Then Exit Sub
@@ -867,10 +867,8 @@ Public NotInheritable Class ETMoveSharedNode
                     End If
                 Else
                     ' A two-vertex line with both ends in the box has no other vertex to anchor a
-                    ' rubber band. It is still recorded, with a message, but adds no feedback
-                    ' point.
+                    ' rubber band. It is not recorded: a message says it cannot be edited.
                     If pContain.Contains(pStPoint) And pContain.Contains(pEnPoint) Then
-                        dicOID_Noinitial.Add(pFeature.OID, "起始点、终点")
                         MsgBox("两个节点已经重合在一起,不能再编辑", vbOKOnly)
                         interiorPt = pStPoint
                     ElseIf pContain.Contains(pStPoint) Then

@@ -35,6 +35,9 @@ Namespace ESRI.ArcGIS.Display
         Sub Start(point As IPoint)
     End Interface
 
+    Public Interface IRubberBand
+    End Interface
+
     Public Interface IAnchorPoint
         Property Symbol As ISymbol
         Sub MoveTo(point As IPoint, display As IDisplay)
