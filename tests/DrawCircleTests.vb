@@ -147,7 +147,10 @@ Public Class DrawCircleTests
         Assert.Empty(Drag(app, tool, 300, 300, 310, 300))
         Assert.Empty(Areas(app))
         Assert.Equal({"InputDialog3"}, Answering(Sub() tool.OnKeyUp(Windows.Forms.Keys.R, 0), "10"))
-        Assert.Empty(Answering(Sub() tool.OnMouseDown(1, 0, px, py)))
+        Assert.Empty(Answering(Sub()
+                                   tool.OnMouseMove(0, 0, px, py)
+                                   tool.OnMouseDown(1, 0, px, py)
+                               End Sub))
         Assert.Equal(1, Areas(app).Length)
         Assert.InRange(Areas(app)(0), 313.0, 314.2)
     End Sub
