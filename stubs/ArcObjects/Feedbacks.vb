@@ -53,13 +53,6 @@ Namespace ESRI.ArcGIS.Display
 
         Public Property Display As IScreenDisplay Implements IDisplayFeedback.Display
 
-        ''' <summary>The free end, where the last MoveTo put it.</summary>
-        Public ReadOnly Property Current As IPoint
-            Get
-                Return m_current
-            End Get
-        End Property
-
         Public Sub Start(point As IPoint) Implements INewLineFeedback.Start
             m_start = CType(CType(point, IClone).Clone(), IPoint)
             m_current = m_start
@@ -123,13 +116,6 @@ Namespace ESRI.ArcGIS.Display
 
         Public Property Display As IScreenDisplay Implements IDisplayFeedback.Display
 
-        ''' <summary>The geometries where the last move left them.</summary>
-        Public ReadOnly Property Geometries As List(Of IGeometry)
-            Get
-                Return m_geometries
-            End Get
-        End Property
-
         Public Sub AddGeometry(geometry As IGeometry) Implements IMoveGeometryFeedback.AddGeometry
             m_geometries.Add(CType(CType(geometry, IClone).Clone(), IGeometry))
         End Sub
@@ -160,12 +146,6 @@ Namespace ESRI.ArcGIS.Display
         Private ReadOnly m_members As New List(Of IDisplayFeedback)
         Private m_display As IScreenDisplay
 
-        Public ReadOnly Property Members As List(Of IDisplayFeedback)
-            Get
-                Return m_members
-            End Get
-        End Property
-
         Public Sub Add(unk As Object) Implements ISet.Add
             m_members.Add(CType(unk, IDisplayFeedback))
         End Sub
@@ -195,12 +175,6 @@ Namespace ESRI.ArcGIS.Display
         Private m_point As IPoint
 
         Public Property Symbol As ISymbol Implements IAnchorPoint.Symbol
-
-        Public ReadOnly Property Location As IPoint
-            Get
-                Return m_point
-            End Get
-        End Property
 
         Public Sub MoveTo(point As IPoint, display As IDisplay) Implements IAnchorPoint.MoveTo
             m_point = CType(CType(point, IClone).Clone(), IPoint)
