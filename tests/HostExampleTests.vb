@@ -28,6 +28,7 @@ Public Class HostExampleTests
         Dim lines As String() = output.ToString().Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
         Assert.Equal(9, lines.Count(Function(l) l.StartsWith("toolbar ") OrElse l.StartsWith("menu ")))
         Assert.Contains(lines, Function(l) l.Trim() = "RenveTia.selPolygon 'Selection Polygonale': disabled")
+        Assert.Contains(lines, Function(l) l.Trim() = "RenveTia.ETSplitPolygonByArea '提取特殊面': disabled")
         Assert.Contains(lines, Function(l) l.Trim() = "RenveTia.ETCenterlines: missing")
         Assert.Contains(lines, Function(l) l.Trim() = "RenveTia.selPolygon: refused, disabled")
     End Sub

@@ -982,7 +982,7 @@ Module GeometryEditTools2
             pFromPl.FromPoint = pRefPl.FromPoint
             pFromPl.ToPoint = pRefPl.ToPoint
             ' pCopyPl is the last line that did not overshoot. The search falls back to it
-            ' whenever a step goes too far.
+            ' whenever a step overshoots by the tolerance or more.
             pCopyPl = New Polyline
             pCopyPl.FromPoint = pFromPl.FromPoint
             pCopyPl.ToPoint = pFromPl.ToPoint
@@ -1017,7 +1017,7 @@ Module GeometryEditTools2
                         dLowestA = dRequired - pFromArea.Area
                         'if gone too far then go back and move in smaller steps
 
-                        If dLowestA < 0 Then
+                        If dLowestA < 0 And Abs(dLowestA) >= dDeltaA Then
                             ' Overshoot: go back to the last good line and cut the step to a
                             ' fifth. With a first step of 20 the next steps are 4, then 0.8, then
                             ' 0.16. The piece then approaches the target from below.
@@ -1074,7 +1074,7 @@ Module GeometryEditTools2
                         dLowestA = (dArea * dRequired / 100) - pFromArea.Area
                         'if gone too far then go back and move in smaller steps
 
-                        If dLowestA < 0 Then
+                        If dLowestA < 0 And Abs(dLowestA) >= dDeltaA Then
                             pFromPl = New Polyline
                             pFromPl.FromPoint = pCopyPl.FromPoint
                             pFromPl.ToPoint = pCopyPl.ToPoint

@@ -6,8 +6,8 @@ Namespace GeometryTools
 ''' <summary>
 ''' The split-by-area tool's non-modal dialog: the side to sweep from (RadioButton1-4), the area or
 ''' percentage asked (maxValue) with its tolerance (minValue), whether maxValue is an area of the first
-''' part (firstPartOption), the clicked polygon's area (txtArea) and the two field names (neigang,
-''' facevalue); the tool hands it its display, document and clicked point.
+''' part (firstPartOption), the clicked polygon's area (txtArea) and the area units the asked values are
+''' given in and turned into (neigang, facevalue); the tool hands it its display, document and clicked point.
 ''' </summary>
 Partial Friend Class SplitAreaForm
     Public m_display As IAppDisplay

@@ -17,9 +17,7 @@ Imports GeometryTools
 
 Namespace RenveTia
 
-<Guid("ea42ec80-fc41-4f3e-8386-3bdfe3290145"), _
- ClassInterface(ClassInterfaceType.None), _
- ComClass(ETSplitPolygonByArea.ClassId, ETSplitPolygonByArea.InterfaceId, ETSplitPolygonByArea.EventsId), ProgId("RenveTia.ETSplitPolygonByArea")> _
+<ComClass(ETSplitPolygonByArea.ClassId, ETSplitPolygonByArea.InterfaceId, ETSplitPolygonByArea.EventsId), ProgId("RenveTia.ETSplitPolygonByArea")> _
 Public NotInheritable Class ETSplitPolygonByArea
     Inherits BaseTool
 
@@ -221,7 +219,7 @@ Public NotInheritable Class ETSplitPolygonByArea
         Dim mLeft As Double
         Dim mRight As Double
         Dim pSplitDone As Boolean
-        Dim Go As Boolean
+        Dim Go As Boolean = True
         Dim FeatCount As Integer
         Dim pActiveView As IActiveView
         Dim pEditLayers As IEditLayers
@@ -357,7 +355,7 @@ Public NotInheritable Class ETSplitPolygonByArea
                 AppState.splitAreaDialog.txtArea.Text = FormatNumber(pArea.Area, 8)
             End If
 
-            Go = ET_CheckAreaValue(RightorLeft, mRight, mLeft)
+            If Go Then Go = ET_CheckAreaValue(RightorLeft, mRight, mLeft)
             lineNo = 7
 
             If Go Then
@@ -431,6 +429,7 @@ Public NotInheritable Class ETSplitPolygonByArea
     Public Overrides Function Deactivate() As Boolean
         If Not AppState.splitAreaDialog Is Nothing Then
             AppState.splitAreaDialog.Close()
+            AppState.splitAreaDialog = Nothing
         End If
 
         Return True

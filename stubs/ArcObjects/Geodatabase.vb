@@ -328,6 +328,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IWorkspace
         ReadOnly Property PathName As String
+        ReadOnly Property Type As esriWorkspaceType
     End Interface
 
     Public Interface IWorkspaceEdit
@@ -349,6 +350,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Private ReadOnly m_operations As New List(Of List(Of Dictionary(Of Integer, Feature)))
 
         Public Property PathName As String = "" Implements IWorkspace.PathName
+        Public Property Type As esriWorkspaceType = esriWorkspaceType.esriFileSystemWorkspace Implements IWorkspace.Type
 
         Public ReadOnly Property Classes As List(Of FeatureClass)
             Get

@@ -262,6 +262,8 @@ Namespace ESRI.ArcGIS.Geometry
         Function Intersect(other As IGeometry, resultDimension As esriGeometryDimension) As IGeometry
         Function Union(other As IGeometry) As IGeometry
         Function Difference(other As IGeometry) As IGeometry
+        ''' <summary>Polygons: the parts left and right of the cutter's direction.</summary>
+        Sub Cut(cutter As IPolyline, ByRef leftGeom As IGeometry, ByRef rightGeom As IGeometry)
         ''' <summary>Polygons: rings made valid, exterior rings clockwise, holes counter-clockwise.</summary>
         Sub Simplify()
         Property IsKnownSimple As Boolean

@@ -131,6 +131,10 @@ Namespace ESRI.ArcGIS.Geometry
             Return Tagged(GeometryNts.FromNtsAs(GeometryNts.ToNts(Me).Difference(GeometryNts.ToNts(other)), Dimension))
         End Function
 
+        Public Sub Cut(cutter As IPolyline, ByRef leftGeom As IGeometry, ByRef rightGeom As IGeometry) Implements ITopologicalOperator.Cut
+            PolygonCutter.Cut(Me, cutter, leftGeom, rightGeom)
+        End Sub
+
         ''' <summary>Overridden where the host's simplify changes something: polygons, polylines and multipoints.</summary>
         Public Overridable Sub Simplify() Implements ITopologicalOperator.Simplify
             m_knownSimple = True

@@ -807,11 +807,15 @@ Namespace ESRI.ArcGIS.Geometry
             Return If(m_parts.Count = 0, Nothing, m_parts(m_parts.Count - 1).LastVertex())
         End Function
 
+        ''' <summary>On an empty curve the from point is its first vertex, and a to point set on a curve of one vertex is its
+        ''' second: a new curve takes its from and to points as a line.</summary>
         Friend Overrides Sub SetFirstVertex(p As IPoint)
+            If m_parts.Count = 0 Then AddPoint(p) : Return
             m_parts(0).UpdatePoint(0, p)
         End Sub
 
         Friend Overrides Sub SetLastVertex(p As IPoint)
+            If PointCount < 2 Then AddPoint(p) : Return
             m_parts(m_parts.Count - 1).UpdatePoint(m_parts(m_parts.Count - 1).PointCount - 1, p)
         End Sub
 
