@@ -1,3 +1,4 @@
+Imports ESRI.ArcGIS.Editor
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.esriSystem
@@ -147,6 +148,61 @@ Friend Module ComHelper
     ''' <summary>The bearing of the line: degrees clockwise from north.</summary>
     Friend Function ET_LineGetAngle(ByVal pLine As ILine) As Double
         Return CogoTools.ET_LineGetAngle2(pLine)
+    End Function
+    ''' <summary>True while the editor runs an edit session.</summary>
+    Friend Function CheckEditor(ByVal pEditor As IEditor) As Boolean
+        Return AccessValidator.ET_CheckEditing(pEditor)
+    End Function
+
+    Friend Function ET_IsEditing(ByVal pEditor As IEditor) As Boolean
+        Return AccessValidator.ET_CheckEditing(pEditor)
+    End Function
+
+    ''' <summary>A one-part polyline through the points in their order, in their spatial reference.</summary>
+    Friend Function GetRoutePolyLineFromMultiPoint(ByVal pPoints As IPointCollection) As IPolyline
+        Dim pPolyline As IPointCollection = New Polyline
+        For i As Integer = 0 To pPoints.PointCount - 1
+            pPolyline.AddPoint(pPoints.Point(i))
+        Next
+        CType(pPolyline, IGeometry).SpatialReference = CType(pPoints, IGeometry).SpatialReference
+        Return CType(pPolyline, IPolyline)
+    End Function
+
+    ''' <summary>The class's XY tolerance, the distance within which its edits treat places as one.</summary>
+    Friend Function getSearchTolerance(ByVal pFeatureClass As IFeatureClass) As Double
+        Return ET_XyTolerance(pFeatureClass)
+    End Function
+
+    ''' <summary>True when the line encloses no area as it is (it is not closed), so it needs a buffer to become one.</summary>
+    Friend Function geoToBeBuffered(ByVal pPolyline As IPolyline) As Boolean
+        Return Not pPolyline.IsClosed
+    End Function
+
+    ''' <summary>A priority for display: -2 (stored as it is, no priority) shows as "NA".</summary>
+    Friend Function ET_FormatNAString(ByVal sValue As String) As String
+        If IsNumeric(sValue) AndAlso CInt(sValue) = -2 Then Return "NA"
+        Return sValue
+    End Function
+
+    ''' <summary>The reverse of ET_FormatNAString: "NA" gives -2.</summary>
+    Friend Function ET_CheckNAString(ByVal sValue As String) As String
+        If UCase(Trim(sValue)) = "NA" Then Return "-2"
+        Return sValue
+    End Function
+    ''' <summary>The distance within which the class's edits snap places together: its XY tolerance.</summary>
+    Friend Function ET_GetSnapTolerance(ByVal pFeatureClass As IFeatureClass) As Double
+        Return ET_GetTolerance(pFeatureClass)
+    End Function
+
+    Friend Function ET_GetDecimalPlaces(ByVal dValue As Double) As Integer
+        Return ET_GetPrecision(dValue)
+    End Function
+
+    ''' <summary>The bearing from the segment's from point to its to point.</summary>
+    Friend Function ET_GetBearingFromLine(ByVal pSegment As ISegment) As Double
+        Dim pLine As ILine = New Line
+        pLine.PutCoords(pSegment.FromPoint, pSegment.ToPoint)
+        Return ET_LineGetAngle(pLine)
     End Function
 End Module
 End Namespace

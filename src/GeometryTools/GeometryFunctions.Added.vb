@@ -3,10 +3,6 @@ Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 
 Namespace GeometryTools
-''' <summary>
-''' The part of GeometryFunctions in the build while GeometryFunctions.vb is not: the arc test GeometryConverter
-''' calls, and ET_PgCompString, which TopologyTools calls, moved here unchanged from that file.
-''' </summary>
 Partial Module GeometryFunctions
 
     ''' <summary>
@@ -21,40 +17,6 @@ Partial Module GeometryFunctions
         Return False
     End Function
 
-    'Name: GetPolygonCompString_Examples
-    'Description: Functions to extract information about a Polygon to compare polygons (i.e. when you split a polygon and want to add the pieces up, or as a filename)
-    'Example 1: ET_PgCompString
-    'returns a string with the centroid, area and length of a polygon
-
-    Public Function ET_PgCompString(pPolygon As IPolygon) As String
-
-        Dim pPointT As IPoint
-        Dim pArea As IArea
-        Dim dL As Double
-        Dim dA As Double
-        Dim s1 As String
-        Dim s2 As String
-        Dim str As String
-        Dim s3 As String
-
-        Try
-            pArea = pPolygon
-            pPointT = pArea.Centroid
-
-            s1 = FormatNumber(pArea.Area, 10)
-            s2 = FormatNumber(pPolygon.Length, 10)
-
-            ' Fields are centroid X, Y, area and perimeter at 10 decimals, joined by ";".
-            ' FormatNumber follows regional settings, so strings compare only when made under the
-            ' same ones.
-            str = FormatNumber(pPointT.X, 10) & ";" & FormatNumber(pPointT.Y, 10) & ";" & s1 & ";" & s2
-
-            ET_PgCompString = str
-        Catch
-            ET_PgCompString = ""
-        End Try
-
-    End Function
 
     ''' <summary>A copy of a closed line without its closing vertex, so that its ends no longer meet.</summary>
     Public Function ET_OpenCurve(ByVal pCurve As IPolycurve2) As IPolycurve2
@@ -220,6 +182,16 @@ Partial Module GeometryFunctions
             If s(i) IsNot Nothing Then Dk(i) = s(i)
         Next
         Return Dk
+    End Function
+    ''' <summary>The centre of the envelope; Nothing for a missing or empty one.</summary>
+    Public Function GetCenterPoint(ByVal pEnvelope As IEnvelope) As IPoint
+        If pEnvelope Is Nothing OrElse pEnvelope.IsEmpty Then Return Nothing
+        Return GeometryHelpers.ET_GetGeometryCentroid(pEnvelope, False)
+    End Function
+    ''' <summary>False when X or Y (with bZ also Z) is not a finite number.</summary>
+    Public Function ET_CheckPointIsFinite(ByVal pPoint As IPoint, ByVal bZ As Boolean) As Boolean
+        If Double.IsNaN(pPoint.X) OrElse Double.IsInfinity(pPoint.X) OrElse Double.IsNaN(pPoint.Y) OrElse Double.IsInfinity(pPoint.Y) Then Return False
+        Return Not bZ OrElse Not (Double.IsNaN(pPoint.Z) OrElse Double.IsInfinity(pPoint.Z))
     End Function
 
 End Module

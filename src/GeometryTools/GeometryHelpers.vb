@@ -1,3 +1,5 @@
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geometry
 
@@ -92,6 +94,62 @@ Friend Module GeometryHelpers
 
     Public Function ET_PointDNM_Ratio(ByVal pPolyline As IPolyline, ByVal pPoint As IPoint, ByVal eExtension As esriSegmentExtension, ByVal bAsRatio As Boolean, ByVal sCaller As String) As Double
         Return ET_GetSegmentPartFromPoint(pPolyline, pPoint, eExtension, bAsRatio, sCaller)
+    End Function
+    ''' <summary>A circle of the radius around the point, as a one-ring polygon with a true arc; Nothing for a radius of 0 or less.</summary>
+    Public Function ET_ConstructPolygonFromPoint(ByVal pCenter As IPoint, ByVal dRadius As Double) As IPolygon
+        If pCenter Is Nothing OrElse dRadius <= 0 Then Return Nothing
+        Dim pArc As IConstructCircularArc = New CircularArc
+        pArc.ConstructCircle(pCenter, dRadius, False)
+        Dim pPolygon As ISegmentCollection = New Polygon
+        pPolygon.AddSegment(CType(pArc, ISegment))
+        CType(pPolygon, IGeometry).SpatialReference = pCenter.SpatialReference
+        Return CType(pPolygon, IPolygon)
+    End Function
+
+    ''' <summary>The shapes of the cursor's lines, in a bag (the layer is not read).</summary>
+    Public Function combineGeometriesCentreLine(ByVal pLayer As IFeatureLayer, ByVal pCursor As IFeatureCursor) As IGeometryCollection
+        Dim pBag As IGeometryCollection = New GeometryBag
+        Dim pFeature As IFeature = pCursor.NextFeature()
+        Do While pFeature IsNot Nothing
+            If pFeature.Shape IsNot Nothing AndAlso Not pFeature.Shape.IsEmpty Then pBag.AddGeometry(pFeature.ShapeCopy)
+            pFeature = pCursor.NextFeature()
+        Loop
+        Return pBag
+    End Function
+    ''' <summary>
+    ''' An area given in one unit, in another. Units are named as typed: hectares, square kilometres, acres,
+    ''' mu, square feet; any other name, "" included, counts as square metres (a projected layer's unit).
+    ''' </summary>
+    Public Function ET_ConvertUnits(ByVal dValue As Double, ByVal sUnitIn As String, ByVal sUnitOut As String) As Double
+        Return dValue * ET_SquareMetres(sUnitIn) / ET_SquareMetres(sUnitOut)
+    End Function
+
+    Private Function ET_SquareMetres(ByVal sUnit As String) As Double
+        Select Case LCase(Trim(sUnit)).Replace(" ", "")
+            Case "ha", "hectare", "hectares", "公顷" : Return 10000
+            Case "km2", "squarekilometers", "squarekilometres", "平方公里", "平方千米" : Return 1000000
+            Case "ac", "acre", "acres" : Return 4046.8564224
+            Case "mu", "亩" : Return 10000 / 15
+            Case "ft2", "squarefeet" : Return 0.09290304
+            Case Else : Return 1
+        End Select
+    End Function
+
+    ''' <summary>A point surely inside the polygon (the flag is not read).</summary>
+    Public Function ET_GetInsidePoint(ByVal pPolygon As IPolygon, ByVal b As Boolean) As IPoint
+        Return ET_GetGeometryCentroid(pPolygon, True)
+    End Function
+
+    Public Function ET_DistanceAlongCurve(ByVal pPolyline As IPolyline, ByVal pPoint As IPoint, ByVal eExtension As esriSegmentExtension, ByVal bAsRatio As Boolean, ByVal sCaller As String) As Double
+        Return ET_GetSegmentPartFromPoint(pPolyline, pPoint, eExtension, bAsRatio, sCaller)
+    End Function
+
+    ''' <summary>A closed ring through the points in their order.</summary>
+    Public Function ET_PolygonsFromPointCollection(ByVal pPoints As IPointCollection) As IRing
+        Dim pRing As IPointCollection = New Ring
+        pRing.AddPointCollection(pPoints)
+        CType(pRing, IRing).Close()
+        Return CType(pRing, IRing)
     End Function
 End Module
 End Namespace
