@@ -167,6 +167,7 @@ Partial Module GraphicsDrawer
         Dim pScreenDisplay As IScreenDisplay
 
         Try
+            If pPoint Is Nothing Then Exit Sub
             ' The envelope is taken here to limit the refresh below to the point's area.
             pEnvelope = pPoint.Envelope
             pMarkerSym = ET_CreateDrawSymbol(9100)
@@ -176,7 +177,6 @@ Partial Module GraphicsDrawer
             pActiveView = pMxDocument.FocusMap
             pMap = pMxDocument.FocusMap
             pGraphicsContainer = pMxDocument.FocusMap
-            If pPoint Is Nothing Then Exit Sub
             pMarkerELe = New MarkerElement
             pMarkerELe.Symbol = pMarkerSym
             pElement = pMarkerELe
@@ -215,6 +215,7 @@ Partial Module GraphicsDrawer
         Dim pScreenDisplay As IScreenDisplay
         Dim pFillShapeElement As IFillShapeElement
         Try
+            If pPolygon Is Nothing Then Exit Sub
             ' Refresh area is the polygon's envelope, taken before simplifying.
             pEnvelope = pPolygon.Envelope
             pFillSymbol = ET_CreateDrawSymbol(9068)
@@ -223,7 +224,6 @@ Partial Module GraphicsDrawer
             pActiveView = pMxDocument.FocusMap
             pMap = pMxDocument.FocusMap
             pGraphicsContainer = pMxDocument.FocusMap
-            If pPolygon Is Nothing Then Exit Sub
             pTopologicalOperator = pPolygon
             ' Simplify acts on the caller's polygon object, so the caller also sees the simplified
             ' geometry.
@@ -263,6 +263,7 @@ Partial Module GraphicsDrawer
         Dim pScreenDisplay As IScreenDisplay
         Dim pLineElement As ILineElement
         Try
+            If pPl Is Nothing Then Exit Sub
             pLineSymbol = ET_CreateDrawSymbol(9083)
             pEnvelope = pPl.Envelope
             Dim gxApplication As ESRI.ArcGIS.Framework.IApplication = AppState.hostApplication
@@ -270,7 +271,6 @@ Partial Module GraphicsDrawer
             pActiveView = pMxDocument.FocusMap
             pMap = pMxDocument.FocusMap
             pGraphicsContainer = pMxDocument.FocusMap
-            If pPl Is Nothing Then Exit Sub
             pLineElement = New LineElement
             pLineElement.Symbol = pLineSymbol
             pElement = pLineElement

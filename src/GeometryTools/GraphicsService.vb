@@ -88,7 +88,7 @@ Module GraphicsService
             ' The field index is looked up once, from the first feature, before sName is
             ' overwritten per feature below. When FindField cannot find the field it returns -1,
             ' and every graphic then gets the field name text itself as its sName.
-            If Len(Trim(sName)) > 0 Then
+            If Len(Trim(sName)) > 0 AndAlso Not pFeature Is Nothing Then
                 lNumFields = pFeature.Fields.FindField(sName)
             Else
                 lNumFields = -1
@@ -261,7 +261,7 @@ NextRecord:
             pFeature = pFeatureCursor.NextFeature
 
             lTmp = 18
-            If Len(Trim(sName)) > 0 Then
+            If Len(Trim(sName)) > 0 AndAlso Not pFeature Is Nothing Then
                 lNumFields = pFeature.Fields.FindField(sName)
             Else
                 lNumFields = -1
@@ -414,7 +414,7 @@ NextRecord:
             pFeature = pFeatureCursor.NextFeature
 
             lTmp = 18
-            If Len(Trim(sName)) > 0 Then
+            If Len(Trim(sName)) > 0 AndAlso Not pFeature Is Nothing Then
                 lNumFields = pFeature.Fields.FindField(sName)
             Else
                 lNumFields = -1
@@ -560,7 +560,7 @@ NextRecord:
             pFeature = pFeatureCursor.NextFeature
 
             lTmp = 18
-            If Len(Trim(sName)) > 0 Then
+            If Len(Trim(sName)) > 0 AndAlso Not pFeature Is Nothing Then
                 lNumFields = pFeature.Fields.FindField(sName)
             Else
                 lNumFields = -1
@@ -671,7 +671,7 @@ NextRecord:
             pFeature = pFeatureCursor.NextFeature
 
             lTmp = 18
-            If Len(Trim(sName)) > 0 Then
+            If Len(Trim(sName)) > 0 AndAlso Not pFeature Is Nothing Then
                 lNumFields = pFeature.Fields.FindField(sName)
             Else
                 lNumFields = -1
@@ -783,7 +783,7 @@ NextRecord:
             pFeature = pFeatureCursor.NextFeature
 
             lTmp = 18
-            If Len(Trim(sName)) > 0 Then
+            If Len(Trim(sName)) > 0 AndAlso Not pFeature Is Nothing Then
                 lNumFields = pFeature.Fields.FindField(sName)
             Else
                 lNumFields = -1
@@ -889,7 +889,7 @@ NextRecord:
             pFeature = pFeatureCursor.NextFeature
 
             lTmp = 18
-            If Len(Trim(sName)) > 0 Then
+            If Len(Trim(sName)) > 0 AndAlso Not pFeature Is Nothing Then
                 lNumFields = pFeature.Fields.FindField(sName)
             Else
                 lNumFields = -1
@@ -985,7 +985,7 @@ NextRecord:
             pFeature = pFeatureCursor.NextFeature
             ' Shape is tested before ShapeCopy, so a feature without geometry returns False
             ' without being copied.
-            pGeometry = pFeature.Shape
+            If Not pFeature Is Nothing Then pGeometry = pFeature.Shape
             If pGeometry Is Nothing Then
                 ET_GraphicPointAtDistance = False
                 Exit Function
@@ -1103,7 +1103,7 @@ NextRecord:
             pFeature = pFeatureCursor.NextFeature
 
             lTmp = 18
-            If Len(Trim(sName)) > 0 Then
+            If Len(Trim(sName)) > 0 AndAlso Not pFeature Is Nothing Then
                 lNumFields = pFeature.Fields.FindField(sName)
             Else
                 lNumFields = -1
@@ -1218,7 +1218,7 @@ NextRecord:
             pFeature = pFeatureCursor.NextFeature
 
             lTmp = 18
-            If Len(Trim(sName)) > 0 Then
+            If Len(Trim(sName)) > 0 AndAlso Not pFeature Is Nothing Then
                 lNumFields = pFeature.Fields.FindField(sName)
             Else
                 lNumFields = -1
@@ -1338,7 +1338,7 @@ NextRecord:
             pFeature = pFeatureCursor.NextFeature
 
             lTmp = 18
-            If Len(Trim(sName)) > 0 Then
+            If Len(Trim(sName)) > 0 AndAlso Not pFeature Is Nothing Then
                 lNumFields = pFeature.Fields.FindField(sName)
             Else
                 lNumFields = -1
@@ -1464,7 +1464,7 @@ NextRecord:
             pFeature = pFeatureCursor.NextFeature
 
             lTmp = 18
-            If Len(Trim(sName)) > 0 Then
+            If Len(Trim(sName)) > 0 AndAlso Not pFeature Is Nothing Then
                 lNumFields = pFeature.Fields.FindField(sName)
             Else
                 lNumFields = -1

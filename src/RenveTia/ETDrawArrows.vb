@@ -123,7 +123,7 @@ Public NotInheritable Class ETDrawArrows
     ''' Recomputes whether the command is enabled. When the toggle is on, it also rebinds to the
     ''' current focus map so the arrows follow a change of map.
     ''' </summary>
-    Private Sub ETGetEnabled()
+    Private Sub ETGetEnabled() Handles m_pEditorEvents.OnStartEditing, m_pEditorEvents.OnCurrentLayerChanged
         Dim pMxDoc As IMxDocument = Nothing
         Dim pActiveView As IActiveView = Nothing
 
@@ -150,7 +150,7 @@ Public NotInheritable Class ETDrawArrows
             'End of the error handles
         End Try
     End Sub
-    Private Sub ETGetEnabledForGMap()
+    Private Sub ETGetEnabledForGMap() Handles m_pEditorEvents.OnStopEditing
 
         Try
             bEnabled = LayerTools.ETCanEdit(ETGlobal.c_sLAYER_ANNOTATIONEDITSESSION)

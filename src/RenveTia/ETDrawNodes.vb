@@ -22,7 +22,6 @@ Imports GeometryTools
 Namespace RenveTia
 <ProgId("RenveTia.ETDrawNodes")> _
 <ComClass(ETDrawNodes.ClassId, ETDrawNodes.InterfaceId, ETDrawNodes.EventsId)> _
-<ClassInterface(ClassInterfaceType.None)> _
 Public NotInheritable Class ETDrawNodes
     Inherits BaseCommand
 
@@ -129,7 +128,7 @@ Public NotInheritable Class ETDrawNodes
         End Get
     End Property
 
-    Private Sub ET_StartCurrentEditSession()
+    Private Sub ET_StartCurrentEditSession() Handles m_pEditorEvents.OnStartEditing, m_pEditorEvents.OnCurrentLayerChanged
         Dim mxd As IMxDocument = Nothing
         Dim AView As IActiveView = Nothing
         Try
@@ -163,7 +162,7 @@ EmbeddedResources.MSGs(4492))
             Call ComHelper.ET_ReleaseObject(AView)
         End Try
     End Sub
-    Private Sub ET_FinishCurrentEditSession()
+    Private Sub ET_FinishCurrentEditSession() Handles m_pEditorEvents.OnStopEditing
         Try
             m_bCurrentEditSession = LayerTools.ET_CheckEditing(EmbeddedResources.MSGs(3024))
         Catch
@@ -207,7 +206,7 @@ EmbeddedResources.MSGs(4575))
     End Sub
 
 
-    Private Sub DrawNodes(ByVal pDisplay As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub DrawNodes(ByVal pDisplay As IDisplay, ByVal phase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
         Dim m_Rect As tagRect
         Dim i As Long

@@ -104,7 +104,7 @@ Public NotInheritable Class ETDrawVertices2
             Return m_DrawingEnabled1
         End Get
     End Property
-    Private Sub DoStartEditing()
+    Private Sub DoStartEditing() Handles m_pEditorEvents.OnStartEditing
         Dim pMxDoc As IMxDocument
         Dim pActiveView As IActiveView
         Dim pApp As IApplication
@@ -142,7 +142,7 @@ Public NotInheritable Class ETDrawVertices2
             ComHelper.ET_ReleaseObject(pActiveView)
         End Try
     End Sub
-    Private Sub DoStopEditing()
+    Private Sub DoStopEditing() Handles m_pEditorEvents.OnStopEditing
         Try
             m_DrawingEnabled = LayerTools.GetET94String("EditinDrawing")
 
@@ -204,7 +204,7 @@ Public NotInheritable Class ETDrawVertices2
         End Try
     End Sub
 
-    Private Sub searchElementByTypeinFeature(ByVal pDisplay As IDisplay, ByVal ElementType As esriViewDrawPhase)
+    Private Sub searchElementByTypeinFeature(ByVal pDisplay As IDisplay, ByVal ElementType As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
         Dim map_scale As Long
         Dim rectEnv As tagRECT
         Dim loop_var As Long

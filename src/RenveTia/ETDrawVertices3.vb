@@ -2,7 +2,6 @@ Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 
 Imports ESRI.ArcGIS.ArcMapUI
-Imports ESRI.ArcGIS.ArcMapUI.IMxDocument
 Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.SystemUI
 
@@ -181,7 +180,7 @@ Public NotInheritable Class ETDrawVertices3
   ''' Re-reads whether the vertices layer is shown. Only when the toggle is on does it attach to the
   ''' focus map's events and refresh, so the vertices are redrawn.
   ''' </summary>
-  Private Sub ETDrawVertices3_Enviro()
+  Private Sub ETDrawVertices3_Enviro() Handles m_pEditorEvents.OnStartEditing
     Dim m_Document As IMxDocument
     Dim m_ActiveView As IActiveView
 
@@ -227,7 +226,7 @@ Public NotInheritable Class ETDrawVertices3
 
   End Sub
 
-  Private Sub ETDrawVertices3_Disable()
+  Private Sub ETDrawVertices3_Disable() Handles m_pEditorEvents.OnStopEditing
     Try
 
       m_VertexExists = LayerTools.ET_IsLayerDisplayed(SettingsModule.Settings.VerticesLayer3)
@@ -310,7 +309,7 @@ Public NotInheritable Class ETDrawVertices3
   ''' Draws each vertex of the configured layer as a marker. This happens only in the geography
   ''' phase and only while toggled on; other phases and the off state draw nothing.
   ''' </summary>
-  Private Sub ET_DrawVertices3(ByVal pDisplay As IDisplay, ByVal drawPhase As esriViewDrawPhase)
+  Private Sub ET_DrawVertices3(ByVal pDisplay As IDisplay, ByVal drawPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
     Dim llTestVertex As Long
     Dim lpRect As tagRECT
     Dim ldViewWindow As Double

@@ -3,7 +3,6 @@ Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 
 Imports ESRI.ArcGIS.ArcMapUI
-Imports ESRI.ArcGIS.ArcMapUI.IMxDocument
 Imports ESRI.ArcGIS.Framework
 Imports ESRI.ArcGIS.SystemUI
 
@@ -166,6 +165,7 @@ Public NotInheritable Class ETEACircleGraphics
   Public Overrides ReadOnly Property Enabled() As Boolean
     Get
       Dim m_BaseLayer As IFeatureLayer
+      If AppState.m_frmBaseMap Is Nothing Then Return False
       If Len(Trim(AppState.m_frmBaseMap.uciNavigationBaseLayer.Text)) > 0 Then
 
         Dim m_LayerName As String
@@ -195,7 +195,7 @@ Public NotInheritable Class ETEACircleGraphics
   ''' Refreshes once while in "graphics" mode and then switches to "result", so later draw calls do
   ''' not refresh again.
   ''' </summary>
-  Private Sub ETEACircleGraphics_Draw(ByVal pDisplay As IDisplay, ByVal drawPhase As esriViewDrawPhase)
+  Private Sub ETEACircleGraphics_Draw(ByVal pDisplay As IDisplay, ByVal drawPhase As esriViewDrawPhase) Handles m_pActiveViewEvents.AfterDraw
 
     Try
       Select Case m_Mode

@@ -95,7 +95,7 @@ Public NotInheritable Class ETPolygonCharacteristics
     Dim NowFlash As Integer
     Dim FindFC As Boolean
     Dim pt As IPoint
-    Private msText As ESRI.ArcGIS.esriSystem.IStatusBar
+    Private msText As ESRI.ArcGIS.Framework.IStatusBar
     Dim pEnv As ESRI.ArcGIS.Geometry.IEnvelope
 
     Dim SearchFCid As Long

@@ -23,7 +23,7 @@ Namespace ESRI.ArcGIS.ArcMapUI
 
     ''' <summary>The host application: one document with its map and command bars, the editor, the status bar and the current tool.</summary>
     Public Class MxApplication
-        Implements IApplication, IMxApplication
+        Implements IApplication, IMxApplication, AppRef
         Private ReadOnly m_document As MxDocument
         Private ReadOnly m_editor As ESRI.ArcGIS.Editor.Editor
         Private ReadOnly m_statusBar As New StatusBar()

@@ -148,8 +148,8 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface IEllipticArc
         Inherits ISegment
         ReadOnly Property CentralAngle As Double
-        ReadOnly Property FromAngle As Double
-        ReadOnly Property ToAngle As Double
+        ReadOnly Property FromAngle(isCWAngle As Boolean) As Double
+        ReadOnly Property ToAngle(isCWAngle As Boolean) As Double
     End Interface
 
     Public Interface IConstructCircularArc
@@ -259,6 +259,7 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface ITopologicalOperator
         ReadOnly Property Boundary As IGeometry
         Function Buffer(distance As Double) As IGeometry
+        Function ConvexHull() As IGeometry
         Function Intersect(other As IGeometry, resultDimension As esriGeometryDimension) As IGeometry
         Function Union(other As IGeometry) As IGeometry
         Function Difference(other As IGeometry) As IGeometry

@@ -119,6 +119,10 @@ Namespace ESRI.ArcGIS.Geometry
             Return Tagged(GeometryNts.FromNtsAs(GeometryNts.ToNts(Me).Buffer(distance), esriGeometryDimension.esriGeometry2Dimension))
         End Function
 
+        Public Function ConvexHull() As IGeometry Implements ITopologicalOperator.ConvexHull
+            Return Tagged(GeometryNts.FromNts(GeometryNts.ToNts(Me).ConvexHull()))
+        End Function
+
         Public Function Intersect(other As IGeometry, resultDimension As esriGeometryDimension) As IGeometry Implements ITopologicalOperator.Intersect
             Return Tagged(GeometryNts.FromNtsAs(GeometryNts.ToNts(Me).Intersection(GeometryNts.ToNts(other)), resultDimension))
         End Function

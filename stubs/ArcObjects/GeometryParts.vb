@@ -807,11 +807,14 @@ Namespace ESRI.ArcGIS.Geometry
             Return If(m_parts.Count = 0, Nothing, m_parts(m_parts.Count - 1).LastVertex())
         End Function
 
+        ''' <summary>On a shape without vertices, setting an end adds it (and setting the other end of a lone vertex adds that), as the host does.</summary>
         Friend Overrides Sub SetFirstVertex(p As IPoint)
+            If PointCount = 0 Then AddPoint(p) : Return
             m_parts(0).UpdatePoint(0, p)
         End Sub
 
         Friend Overrides Sub SetLastVertex(p As IPoint)
+            If PointCount < 2 Then AddPoint(p) : Return
             m_parts(m_parts.Count - 1).UpdatePoint(m_parts(m_parts.Count - 1).PointCount - 1, p)
         End Sub
 
