@@ -2,6 +2,7 @@ Imports System.Windows.Forms
 Imports ESRI.ArcGIS.ADF.BaseClasses
 Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 Imports GeometryTools
 Imports RenveTia
@@ -19,6 +20,24 @@ Public Class IdentifyTests
         SettingsModule.Settings.IdentifyLayer = "parcels"
         Return map
     End Function
+
+    ''' <summary>A line of vertices (x, y, z) in a new class with Z values, added to the map as the identify layer.</summary>
+    Private Shared Sub AddZLine(map As Map, ParamArray xyz As Double())
+        Dim fc As New FeatureClass("heights", esriGeometryType.esriGeometryPolyline, Nothing, Nothing, True)
+        Dim pc As IPointCollection = New Polyline()
+        For i As Integer = 0 To xyz.Length - 1 Step 3
+            Dim p As New ESRI.ArcGIS.Geometry.Point With {.Z = xyz(i + 2)}
+            p.PutCoords(xyz(i), xyz(i + 1))
+            pc.AddPoint(p)
+        Next
+        Dim f As IFeature = fc.CreateFeature()
+        f.Shape = CType(pc, IGeometry)
+        f.Store()
+        Dim view As IEnvelope = map.Extent
+        map.AddLayer(New FeatureLayer With {.Name = "heights", .FeatureClass = fc})
+        map.Extent = view
+        SettingsModule.Settings.IdentifyLayer = "heights"
+    End Sub
 
     Private Shared Function Names(map As Map) As String()
         Return map.Elements.Select(Function(e) CType(e, IElementProperties).Name).ToArray()
@@ -64,6 +83,19 @@ Public Class IdentifyTests
         Dim grid = Identify(New ETPolylineCharacteristics(), map, 2, 2, "[72619]", Function() AppState.ET_Win)
         Assert.Equal({"1", FormatNumber(0, 4), FormatNumber(0, 4), FormatNumber(3, 4), FormatNumber(4, 4), FormatNumber(5, 4), "36[15529]52[15642]" & CStr(11.64) & """"}, grid.Take(7))
         Assert.Equal({"1", "1", "0", "True", "1", "False"}, grid.Skip(7).Take(6))
+    End Sub
+
+    <Fact>
+    Public Sub PolylineSlopesInAClassWithHeights()
+        Dim map = Setup(esriGeometryType.esriGeometryPolyline)
+        AddZLine(map, 0, 0, 0, 4, 0, 3, 8, 0, 0)
+        Dim tool As New ETPolylineCharacteristics()
+        Assert.Empty(Answering(Sub() tool.OnMouseDown(1, 0, 2, 600)))
+        Dim grid = AppState.ET_Win.dataGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(1).Value)).ToArray()
+        tool.Deactivate()
+        ' Length over the ground, highest and lowest Z, over-ground lengths rising and falling, steepest rise and fall, mean slopes up and down.
+        Dim slope As String = FormatNumber(Math.Atan(0.75) * 180 / Math.PI, 6)
+        Assert.Equal({FormatNumber(10, 6), FormatNumber(3, 6), FormatNumber(0, 6), FormatNumber(5, 6), FormatNumber(5, 6), slope, slope, slope, slope}, grid.Skip(13).Take(9))
     End Sub
 
     <Fact>
