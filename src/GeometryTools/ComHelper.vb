@@ -217,9 +217,7 @@ Friend Module ComHelper
 
     ''' <summary>The bearing of the segment's chord, degrees clockwise from north.</summary>
     Friend Function ET_getBearingFromSegment(ByVal pSegment As ISegment) As Double
-        Dim pLine As ILine = New Line
-        pLine.PutCoords(pSegment.FromPoint, pSegment.ToPoint)
-        Return ET_LineGetAngle(pLine)
+        Return ET_GetBearingFromLine(pSegment)
     End Function
 
 
