@@ -1,7 +1,7 @@
 Namespace GeometryTools
 ''' <summary>
-''' The registration checks of the module functions: each pair reads the machine's stored registration
-''' and tests it as the licence check of the commands does. Unregistered, the functions refuse feature
+''' The registration checks of the module functions: each pair tests the licence sum of the commands,
+''' which nothing fills here, so every pair answers "not registered" and the functions refuse feature
 ''' classes of 100 or more features.
 ''' </summary>
 Friend Module AccessValidator
@@ -9,7 +9,7 @@ Friend Module AccessValidator
     Friend ReadOnly etResources As New HiddenStrings("etResources")
 
     Friend Function GetRegistrationKey() As String
-        Return LookupTables.StoredRegistration()
+        Return Nothing
     End Function
 
     Friend Function IsRegistered(ByVal sKey As Object) As Boolean

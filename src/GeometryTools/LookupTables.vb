@@ -23,32 +23,16 @@ Module LookupTables
     Friend ReadOnly item_spver As String = Placeholder("LookupTables.item_spver")
     Friend ReadOnly msg_to_code As String = Placeholder("LookupTables.msg_to_code")
 
-    ''' <summary>The machine's stored registration, Nothing where there is none.</summary>
-    Friend Function StoredRegistration() As String
-        Return TryCast(Microsoft.Win32.Registry.GetValue("HKEY_CURRENT_USER\Software\RenveTia", "Registration", Nothing), String)
-    End Function
-
-    ''' <summary>
-    ''' Fills SymbolIndexes from a registration, one digit an entry. Without one the table is all
-    ''' zeros and the licence sum the classes test is 0.
-    ''' </summary>
-    Friend Sub FillTable(ByVal registration As String)
-        Array.Clear(SymbolIndexes, 0, SymbolIndexes.Length)
-        If registration Is Nothing Then Exit Sub
-        For i As Integer = 0 To Math.Min(registration.Length, SymbolIndexes.Length) - 1
-            If Char.IsDigit(registration(i)) Then SymbolIndexes(i) = AscW(registration(i)) - AscW("0"c)
-        Next
-    End Sub
-
-    ''' <summary>True when the registration fills the table so that the licence sum is 28.</summary>
+    ''' <summary>The licence sum the classes test over the table: 2*d(5)+d(2)+d(9)+2*d(8) = 28.</summary>
     Friend Function IsValidRegistration(ByVal registration As String) As Boolean
-        FillTable(registration)
         Return 2 * SymbolIndexes(5) + SymbolIndexes(2) + SymbolIndexes(9) + 2 * SymbolIndexes(8) = 28
     End Function
 
-    ''' <summary>Fills the table from the machine's stored registration.</summary>
+    ''' <summary>
+    ''' The registration scheme that fills the table is not part of these sources: nothing is read
+    ''' into it, so it stays at zero and the licence sum is 0.
+    ''' </summary>
     Friend Sub Initialize()
-        FillTable(StoredRegistration())
     End Sub
 
     Friend Sub check_license()
