@@ -294,6 +294,8 @@ Namespace GeometryTools
                     Dim p2 As IRelationalOperator
                     Dim p3 As IRelationalOperator
 
+                    ComHelper.ET_ReleaseObject(pCursor)
+                    pCursor = Nothing
                     pCursor = LayerTools.ET_CreateSpatialFilteredCursor(pPolygon, pFClass, pSpatialRef, _
                         "NONE", _
                         vbNullString)
@@ -522,7 +524,7 @@ Namespace GeometryTools
                                           ByVal fieldDic As Dictionary(Of String, String)) As Boolean
             Dim bExist As Boolean
             Dim lAreaIndex As Integer
-            Dim dblArea As Integer
+            Dim dblArea As Double
             Dim deleteAREA As String = ""
             Dim bSingle As Boolean
             Dim pFieldDic As Dictionary(Of Integer, String)
@@ -533,6 +535,8 @@ Namespace GeometryTools
             Dim fieldIndex As Integer
             Dim pField As IField
             Dim isValueValid As Boolean
+            Dim pWorkspaceEdit As IWorkspaceEdit = Nothing
+            Dim sWorkSpaceName As String = ""
 
             Try
                 ' The area is written only when ET_CalculateArea returns True and ET_FieldExist
@@ -605,10 +609,8 @@ Namespace GeometryTools
 19:
                 Next key
                 '更新
-                Dim pWorkspaceEdit As IWorkspaceEdit
                 Dim pWorkspace As IWorkspace
 
-                Dim sWorkSpaceName As String
                 sWorkSpaceName = ""
 2:              pWorkspace = LayerTools.GetWorkSpace(pTargetFClass, sWorkSpaceName)
 
@@ -638,6 +640,14 @@ Namespace GeometryTools
                 ' Erl gives the last numeric label passed before the error, e.g. 4 if
                 ' UpdateFeature threw.
                 MsgBox(Err.Description & "at line:" & Erl())
+                If Not bEditing AndAlso sWorkSpaceName <> "ArcCatalog" AndAlso Not pWorkspaceEdit Is Nothing Then
+                    If pWorkspaceEdit.IsBeingEdited() Then
+                        If TypeOf pWorkspaceEdit Is IWorkspaceEdit2 AndAlso CType(pWorkspaceEdit, IWorkspaceEdit2).IsInEditOperation Then
+                            pWorkspaceEdit.AbortEditOperation()
+                        End If
+                        pWorkspaceEdit.StopEditing(False)
+                    End If
+                End If
                 ET_UpdateAttributes = False
                 Exit Function
             End Try

@@ -340,9 +340,13 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function IsBeingEdited() As Boolean
     End Interface
 
+    Public Interface IWorkspaceEdit2
+        ReadOnly Property IsInEditOperation As Boolean
+    End Interface
+
     ''' <summary>A workspace holding feature classes; an edit session snapshots them and an aborted operation or a discarded session puts them back.</summary>
     Public Class Workspace
-        Implements IWorkspace, IWorkspaceEdit
+        Implements IWorkspace, IWorkspaceEdit, IWorkspaceEdit2
         Private ReadOnly m_classes As New List(Of FeatureClass)
         Private m_editing As Boolean
         Private m_sessionStart As List(Of Dictionary(Of Integer, Feature))
@@ -365,7 +369,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property IsInOperation As Boolean
+        Public ReadOnly Property IsInOperation As Boolean Implements IWorkspaceEdit2.IsInEditOperation
             Get
                 Return m_operationStart IsNot Nothing
             End Get
