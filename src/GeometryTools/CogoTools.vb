@@ -228,6 +228,13 @@ Module CogoTools
             Call ET_AddField(pFeatureClass, sf412, st119, 12, lLinPrec, "", 0)
             Call ET_AddField(pFeatureClass, sf413, st119, 12, lLinPrec, "", 0)
 
+            For Each sName As String In New String() {sf132, sf210, sf220, sf230, sf240, sf280, sf411, sf412, sf413}
+                If pFeatureClass.FindField(sName) = -1 Then
+                    MsgBox(st55)
+                    Return False
+                End If
+            Next
+
             Return True
 
         Catch ex As Exception
