@@ -139,9 +139,14 @@ L_Loop:
                                     pPoint = GeometryFunctions.ET_PointAtPosition(pPolyTemp, dAlong, True)
 
                                 End If
-                                ' The point is in inSref because of the output spatial reference.
+                                ' In window mode the point is in inSref because of the output spatial
+                                ' reference; in whole-map mode it is in the feature class reference.
                                 ' It is tagged and projected to the map before DrawPoint.
-                                pPoint.SpatialReference = inSref
+                                If sWhat = "window" Then
+                                    pPoint.SpatialReference = inSref
+                                Else
+                                    pPoint.SpatialReference = CType(pFeatureClass, IGeoDataset).SpatialReference
+                                End If
                                 pPoint.Project(pMap.SpatialReference)
                                 Display.DrawPoint(pPoint)
                             End If
@@ -577,6 +582,7 @@ L_Nextpoint:
             iDec = ComHelper.ConvertToleranceToDec(d)
 
             Dim DictionaryEndPoints As New Dictionary(Of String, String)
+            Dim DictionaryTruePoints As New Dictionary(Of String, IPoint)
             Dim pQueryFilter As ISpatialFilter
             pQueryFilter = New SpatialFilter
             With pQueryFilter
@@ -655,6 +661,7 @@ L_Loop:
 
                 If Not DictionaryEndPoints.ContainsKey(sPointOID1) Then
                     DictionaryEndPoints.Add(sPointOID1, Line_OID.ToString)
+                    DictionaryTruePoints.Add(sPointOID1, pP1)
                 Else
                     sValues = DictionaryEndPoints.Item(sPointOID1)
                     ' A line whose two ends round to the same key adds its OID twice and counts as
@@ -664,6 +671,7 @@ L_Loop:
 
                 If Not DictionaryEndPoints.ContainsKey(sPointOID2) Then
                     DictionaryEndPoints.Add(sPointOID2, Line_OID.ToString)
+                    DictionaryTruePoints.Add(sPointOID2, pP2)
                 Else
                     sValues = DictionaryEndPoints.Item(sPointOID2)
                     DictionaryEndPoints.Item(sPointOID2) = sValues & ", " & Line_OID
@@ -694,9 +702,14 @@ L_NextLine:
                 iOID = UBound(sSplit)
                 Dim pMPoint As IPoint
                 pMPoint = New Point
-                ' The strings are turned back into Double under the same regional settings that
+                ' With bTrueCoords the first exact end found for the key is used. Otherwise the
+                ' strings are turned back into Double under the same regional settings that
                 ' formatted them.
-                pMPoint.PutCoords(PointCoords(0), PointCoords(1))
+                If bTrueCoords Then
+                    pMPoint.PutCoords(DictionaryTruePoints.Item(pKey).X, DictionaryTruePoints.Item(pKey).Y)
+                Else
+                    pMPoint.PutCoords(PointCoords(0), PointCoords(1))
+                End If
                 pMPoint.ID = iOID
                 If nType = "any point" Then
                     pPointColl.AddPoint(pMPoint)
