@@ -161,6 +161,7 @@ exit_sub:
             End If
         Catch ex As Exception
             Dim mResult As Microsoft.VisualBasic.MsgBoxResult = MsgBox(Err.Description & "Function Module: modETCommonPLine, Function Name: ETE_CreateMemPlines")
+            bReturn = ComHelper.m_bET_KillProgressDialog(pProDiag, pStepPro, pTrackC)
             Return Nothing
         End Try
     End Function
