@@ -521,6 +521,8 @@ SkipFeatureCleanA:
             ' line, a midpoint inside the polygon deletes it, and lines outside stay. Lines with
             ' empty shapes are deleted outright.
             If sAction = EmbeddedResources.GetString(8924) Then
+                ComHelper.ET_ReleaseObject(pFCursor)
+                pFCursor = Nothing
                 pFCursor = LayerTools.geoFeatureBoundingBoxIn(pPolygon, pFclass, pSpatRef, EmbeddedResources.GetString(266), EmbeddedResources.GetString(474))
                 pRelOp2 = pPolygon
                 pRelOp = pLine
@@ -1497,8 +1499,10 @@ SkipFeature9:
 
             If bAdd Then
                 bok = ET_StoreFeature(pPolyline, pFclass, bEditing, fieldDic)
+                If bok = False Then Return False
                 Select Case sAction
                     Case EmbeddedResources.GetString(2122)
+                        pRefresh.Add(pPolyline)
                         Return True
                     Case Else
                         'add the code for the intersect or polygon - with feature subdivide
@@ -1565,7 +1569,7 @@ SkipFeature9:
             'Add the new shape into the invalid area
             bok = ET_StoreFeature(pPoint, pFclass, bEditing, fieldDic)
             pRefresh.Add(pPoint)
-            Return True
+            Return bok
         Catch
             MsgBox(Err.Description & EmbeddedResources.GetString(14500) & CStr(lQC))
             Return False
@@ -1589,6 +1593,8 @@ SkipFeature9:
         Dim lTargetField As Integer, lField As Integer
         Dim sFieldValue As String
         Dim sKeyVal As Object
+        Dim pOpenWSE As IWorkspaceEdit = Nothing
+        Dim bOpOpen As Boolean = False
 
         Try
 
@@ -1698,7 +1704,9 @@ SkipFieldAssit:
                     ' True enables undo and redo for the session; StopEditing(True) below saves
                     ' the edits.
                     pWSE.StartEditing(True)
+                    pOpenWSE = pWSE
                     pWSE.StartEditOperation()
+                    bOpOpen = True
                 End If
             End If
             lQC = 4
@@ -1713,7 +1721,9 @@ SkipFieldAssit:
             If bEditing = False Then
                 If Not sEditing = EmbeddedResources.GetString(14638) Then
                     pWSE.StopEditOperation()
+                    bOpOpen = False
                     pWSE.StopEditing(True)
+                    pOpenWSE = Nothing
                 End If
             End If
 
@@ -1721,6 +1731,10 @@ SkipFieldAssit:
 
             Return True
         Catch
+            If Not pOpenWSE Is Nothing Then
+                If bOpOpen Then pOpenWSE.AbortEditOperation()
+                pOpenWSE.StopEditing(False)
+            End If
             MsgBox(Err.Description & EmbeddedResources.GetString(14645) & CStr(lQC))
             Return False
         Finally
