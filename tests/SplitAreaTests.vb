@@ -11,9 +11,9 @@ Imports RenveTia
 ''' </summary>
 Public Class SplitAreaTests
     ''' <summary>The edit layer, editing: a 10 by 10 square (OID 1) and its neighbour on the right (OID 2).</summary>
-    Private Shared Function Setup(ByRef layer As FeatureLayer) As MxApplication
+    Private Shared Function Setup(ByRef layer As FeatureLayer, Optional side As Double = 10) As MxApplication
         Dim app = NewApp()
-        layer = AddLayer(app, "parcels", esriGeometryType.esriGeometryPolygon, Square(0, 0, 10), Square(10, 0, 10))
+        layer = AddLayer(app, "parcels", esriGeometryType.esriGeometryPolygon, Square(0, 0, side), Square(side, 0, side))
         app.Editor.StartEditing(CType(layer.FeatureClass, IDataset).Workspace)
         app.Editor.SetCurrentLayer(layer, 0)
         Return app
@@ -80,6 +80,12 @@ Public Class SplitAreaTests
         Assert.Empty(Split(app, layer, False, 30, done))
         Assert.True(done)
         AssertThirtyAndSeventy(layer)
+        app.Editor.StopEditing(True)
+
+        ' The tolerance of 0.5 is in percent whatever the size: 30 % of a 2 by 2 square is 1.2.
+        app = Setup(layer, 2)
+        Split(app, layer, False, 30, done)
+        Assert.InRange(NewParts(layer).Min(Function(f) CType(f.Shape, IArea).Area), 1.18, 1.22)
         app.Editor.StopEditing(True)
 
         app = Setup(layer)

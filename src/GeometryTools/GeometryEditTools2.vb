@@ -1053,7 +1053,7 @@ Module GeometryEditTools2
                     MsgBox(ValvaNor.MsgsApp.ntx(19735))
                     Return Nothing
                 End If
-                dLowestA = dArea
+                dLowestA = 999999999.0#
                 Do Until Abs(dLowestA) < dDeltaA
                     If i > 0 Then
                         pTrans2D = pFromPl
@@ -1070,8 +1070,8 @@ Module GeometryEditTools2
                         pFromArea = pPgTo
 
                         ' The target is dRequired percent of the whole area; 25 % of 800 gives
-                        ' 200. The gap is kept in area units.
-                        dLowestA = (dArea * dRequired / 100) - pFromArea.Area
+                        ' 200. The gap is kept in percent, like the tolerance.
+                        dLowestA = dRequired - (pFromArea.Area / dArea * 100)
                         'if gone too far then go back and move in smaller steps
 
                         If dLowestA < 0 And Abs(dLowestA) >= dDeltaA Then
@@ -1231,6 +1231,7 @@ Module GeometryEditTools2
                 pInPoint = dictInsertPoint(pIns)
                 ' The neighbour is found again by its inside point, and the first feature returned
                 ' is the one snapped.
+                ComHelper.ET_ReleaseObject(pFeatureCursor92)
                 pFeatureCursor92 = LayerTools.ET_SelectByGeometry(pInPoint, pFLayer.FeatureClass, pInSpRef, ValvaNor.MsgsApp.ntx(266), ValvaNor.MsgsApp.ntx(287))
                 pFeature3 = pFeatureCursor92.NextFeature
                 If Not pFeature3 Is Nothing Then
@@ -1447,8 +1448,8 @@ Module GeometryEditTools2
     End Function
 
     ''' <summary>
-    ''' The new ring starts at the end point of the longest segment, so the longest segment becomes
-    ''' the closing segment. With segments 0 to 4 and longest 2, the end points used are those of 2,
+    ''' The new ring starts at the start point of the longest segment, so the longest segment becomes
+    ''' the first segment. With segments 0 to 4 and longest 2, the start points used are those of 2,
     ''' 3, 4, 0, 1. Only the last ring is kept, which suits the one-ring polygons passed by
     ''' ET_SquarePolygonAnglesRun.
     ''' </summary>
@@ -1506,7 +1507,7 @@ Module GeometryEditTools2
                     If i = dLongestN Then bg = True
 
                     If bg = True Then
-                        pRingPC2.AddPoint(pSeg02.ToPoint)
+                        pRingPC2.AddPoint(pSeg02.FromPoint)
                     Else
                         pSegColl002.AddSegment(pSeg02)
                     End If
@@ -1515,7 +1516,7 @@ Module GeometryEditTools2
                 If pSegColl002.SegmentCount > 0 Then
                     For i = 0 To pSegColl002.SegmentCount - 1
                         pSeg02 = pSegColl002.Segment(i)
-                        pRingPC2.AddPoint(pSeg02.ToPoint)
+                        pRingPC2.AddPoint(pSeg02.FromPoint)
                     Next i
                 End If
                 pRing2 = pRingPC2
@@ -1755,7 +1756,7 @@ Module GeometryEditTools2
                 pSegment2 = CogoTools.ET_SegmentFromAngleDistance(pPreviousSegment, 360 - dAngle, pAtt(j).dist)
                 ' If squaring would swing a segment more than 80 degrees from its measured
                 ' bearing, the measured bearing is used instead.
-                If Abs(dBearingTo - ComHelper.ET_GetBearingFromLine(pSegment2)) > 80 Then
+                If Abs(IEEERemainder(dBearingTo - ComHelper.ET_GetBearingFromLine(pSegment2), 360)) > 80 Then
                     pSegment2 = CogoTools.GetSegmentFromBearingAndDistance(pPreviousSegment.ToPoint.X, pPreviousSegment.ToPoint.Y, dBearingTo, pAtt(j).dist)
                 End If
 
@@ -2064,7 +2065,7 @@ Module GeometryEditTools2
 
                 pSegment2 = CogoTools.ET_SegmentFromAngleDistance(pPreviousSegment, 360 - dAngle, pAtt(j).dist)
                 ' The bearing fallback here uses the same tolerance that chose the corners.
-                If Abs(dBearingTo - ComHelper.ET_GetBearingFromLine(pSegment2)) > dAngTol Then
+                If Abs(IEEERemainder(dBearingTo - ComHelper.ET_GetBearingFromLine(pSegment2), 360)) > dAngTol Then
                     pSegment2 = CogoTools.GetSegmentFromBearingAndDistance(pPreviousSegment.ToPoint.X, pPreviousSegment.ToPoint.Y, dBearingTo, pAtt(j).dist)
                 End If
 
@@ -2112,8 +2113,8 @@ Module GeometryEditTools2
 
     ''' <summary>
     ''' Returns the corner angle at the vertex shared by pS0's end and pS1's start, measured on the
-    ''' polygon's inside. p1x lies 95 % along pS0, next to the shared vertex. p2x lies 95 % along
-    ''' pS1, near pS1's far end. The midpoint of the line p1x-p2x is tested against the boundary.
+    ''' polygon's inside. p1x lies 95 % along pS0, next to the shared vertex. p2x lies 5 % along
+    ''' pS1, next to the shared vertex. The midpoint of the line p1x-p2x is tested against the boundary.
     ''' </summary>
     Public Function ET_GetInternalAnglePgSegments(ByVal pS0 As ILine, ByVal pS1 As ILine, ByVal pPg As IPolygon) As Double
         'returns the inside angle between two connected segments
@@ -2139,7 +2140,7 @@ Module GeometryEditTools2
             Dim p1x As IPoint = New Point
             Dim p2x As IPoint = New Point
             pPl.QueryPoint(esriSegmentExtension.esriNoExtension, 0.95, True, p1x)
-            pPl180.QueryPoint(esriSegmentExtension.esriNoExtension, 0.95, True, p2x)
+            pPl180.QueryPoint(esriSegmentExtension.esriNoExtension, 0.05, True, p2x)
 
             pMidPl = New Polyline
             pMidPl.FromPoint = p1x
