@@ -41,14 +41,18 @@ Partial Module GraphicsDrawer
             pSimpleLineSymbol.Width = 2
 
             With pscreendisplay
-                ' StartDrawing must be paired with FinishDrawing. If SetSymbol or DrawPolyline
-                ' throws, FinishDrawing is skipped and the empty Catch hides the error.
+                ' StartDrawing must be paired with FinishDrawing, so FinishDrawing runs in a Finally
+                ' and an error from SetSymbol or DrawPolyline is passed on to the caller.
                 .StartDrawing(pscreendisplay.hDC, ESRI.ArcGIS.Display.esriScreenCache.esriNoScreenCache)
-                .SetSymbol(pSimpleLineSymbol)
-                .DrawPolyline(pL)
-                .FinishDrawing()
+                Try
+                    .SetSymbol(pSimpleLineSymbol)
+                    .DrawPolyline(pL)
+                Finally
+                    .FinishDrawing()
+                End Try
             End With
         Catch
+            Throw
         Finally
             ' Runs on success and on failure.
             ET_ReleaseObject(pmxdocument)
@@ -79,11 +83,15 @@ Partial Module GraphicsDrawer
 
             With pscreendisplay
                 .StartDrawing(pscreendisplay.hDC, ESRI.ArcGIS.Display.esriScreenCache.esriNoScreenCache)
-                .SetSymbol(pSimpleFillSymbol)
-                .DrawPolygon(pG)
-                .FinishDrawing()
+                Try
+                    .SetSymbol(pSimpleFillSymbol)
+                    .DrawPolygon(pG)
+                Finally
+                    .FinishDrawing()
+                End Try
             End With
         Catch
+            Throw
         Finally
             ET_ReleaseObject(pmxdocument)
         End Try
@@ -103,11 +111,15 @@ Partial Module GraphicsDrawer
 
             With pscreendisplay
                 .StartDrawing(pscreendisplay.hDC, ESRI.ArcGIS.Display.esriScreenCache.esriNoScreenCache)
-                .SetSymbol(pFillSymbol2)
-                .DrawPolygon(pG)
-                .FinishDrawing()
+                Try
+                    .SetSymbol(pFillSymbol2)
+                    .DrawPolygon(pG)
+                Finally
+                    .FinishDrawing()
+                End Try
             End With
         Catch
+            Throw
         Finally
             ET_ReleaseObject(pmxdocument)
         End Try
@@ -135,11 +147,15 @@ Partial Module GraphicsDrawer
 
             With pscreendisplay
                 .StartDrawing(pscreendisplay.hDC, ESRI.ArcGIS.Display.esriScreenCache.esriNoScreenCache)
-                .SetSymbol(pSimpleMarkerSymbol)
-                .DrawPoint(pnt)
-                .FinishDrawing()
+                Try
+                    .SetSymbol(pSimpleMarkerSymbol)
+                    .DrawPoint(pnt)
+                Finally
+                    .FinishDrawing()
+                End Try
             End With
         Catch
+            Throw
         Finally
             ET_ReleaseObject(pmxdocument)
         End Try
@@ -365,10 +381,9 @@ Partial Module GraphicsDrawer
         Dim pScreenDisplay As IScreenDisplay
         Try
             pRgbColor = New RgbColor
-            ' Only the three listed names set a colour. Any other value, including the default
-            ' "Red", gives black.
+            ' Only the listed names set a colour. Any other value gives black.
             Select Case sColor
-                Case "红色"
+                Case "红色", "Red"
                     pRgbColor.Red = 255
                     pRgbColor.Green = 0
                     pRgbColor.Blue = 0
@@ -458,30 +473,33 @@ Partial Module GraphicsDrawer
             ' Prepare the display for flashing the geometry
             Dim appDisplay As IAppDisplay = pDisplay
             Dim previousCache As Short
+            previousCache = appDisplay.ActiveCache
             ' Drawing with no screen cache puts the flash straight on the window, so it is erased
             ' by the Invalidate below.
             appDisplay.ActiveCache = ESRI.ArcGIS.Display.esriScreenCache.esriNoScreenCache
             appDisplay.StartDrawing(0, ESRI.ArcGIS.Display.esriScreenCache.esriNoScreenCache)
-            appDisplay.SetSymbol(symbol)
+            Try
+                appDisplay.SetSymbol(symbol)
 
-            ' Flash the geometry
-            For j As Long = 0 To 3 * lTimes - 1
-                ' Draw the geometry
-                Select Case pShape.GeometryType
-                    Case esriGeometryType.esriGeometryPoint
-                        appDisplay.DrawPoint(pShape)
-                    Case esriGeometryType.esriGeometryMultipoint
-                        appDisplay.DrawMultipoint(pShape)
-                    Case esriGeometryType.esriGeometryPolyline
-                        appDisplay.DrawPolyline(pShape)
-                End Select
+                ' Flash the geometry
+                For j As Long = 0 To 3 * lTimes - 1
+                    ' Draw the geometry
+                    Select Case pShape.GeometryType
+                        Case esriGeometryType.esriGeometryPoint
+                            appDisplay.DrawPoint(pShape)
+                        Case esriGeometryType.esriGeometryMultipoint
+                            appDisplay.DrawMultipoint(pShape)
+                        Case esriGeometryType.esriGeometryPolyline
+                            appDisplay.DrawPolyline(pShape)
+                    End Select
 
 
-                Threading.Thread.Sleep(50)
-            Next
-
-            appDisplay.FinishDrawing()
-            appDisplay.ActiveCache = previousCache
+                    Threading.Thread.Sleep(50)
+                Next
+            Finally
+                appDisplay.FinishDrawing()
+                appDisplay.ActiveCache = previousCache
+            End Try
 
             Dim pEnv As IEnvelope
             pEnv = pShape.Envelope
@@ -496,6 +514,7 @@ Partial Module GraphicsDrawer
             ' Redraws the expanded area to remove the flash.
             pDisplay.Invalidate(pEnv, True, previousCache)
         Catch
+            Throw
         End Try
     End Sub
 
