@@ -613,7 +613,7 @@ Public NotInheritable Class selCircle
         MyBase.m_message = ChrW(28023) & ChrW(39029) & ChrW(26680) & ChrW(28216) & ChrW(80) & ChrW(97) & ChrW(110) & ChrW(28369) & ChrW(22260) & ChrW(31561) 'localizable text 
         MyBase.m_toolTip = ChrW(28023) & ChrW(39029) & ChrW(26680) & ChrW(28216) & ChrW(80) & ChrW(97) & ChrW(110) & ChrW(28369) & ChrW(22260) & ChrW(31561) 'localizable text 
 
-        MyBase.m_name = "SelBox"              'unique command name
+        MyBase.m_name = "SelCircle"              'unique command name
 
         MyBase.m_helpID = 1026
         m_checked = False
