@@ -176,6 +176,7 @@ Public NotInheritable Class ETDensifyCommand
         Dim pForm As InputDialog
         Dim booKeepAttrib As Boolean
         Dim booResult As Boolean
+        Dim booOpStarted As Boolean = False
 
 
         Try
@@ -239,6 +240,7 @@ Public NotInheritable Class ETDensifyCommand
             pCursor2.SetCursor(2)
             ' Everything between StartOperation and StopOperation becomes a single undoable step.
             m_pEditor.StartOperation()
+            booOpStarted = True
 
             booResult = EditTools.ET_Densify(pCursor, ETGlobal.c_sID, dblTol1, dblTol2, pSRs, pMoSRs, count, pInvRegion, AppState.hostApplication)
             ' The whole dataset extent is invalidated, whatever booResult is, so every changed
@@ -247,10 +249,12 @@ Public NotInheritable Class ETDensifyCommand
             pInvRegion.Invalidate(esriScreenCache.esriAllScreenCaches)
             ' This text names the operation in the editor's Undo list.
             m_pEditor.StopOperation("RenveTia Operation:Densification by tolerance")
+            booOpStarted = False
 
             ' Refreshes any open attribute table so it shows the densified features.
             TableWindowHelper.ET_RefreshTable(pFeatLayer)
         Catch ex As Exception
+            If booOpStarted Then m_pEditor.AbortOperation()
             MsgBox(CStr("Error Number: " & CStr(Err.Number) & " Error Descriprion: " & Err.Description & " Error Source: " & Err.Source) & " on OnClick ", , Nothing)
             'End of the error handles
         Finally
