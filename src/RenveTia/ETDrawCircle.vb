@@ -366,6 +366,7 @@ Public NotInheritable Class ETDrawCircle
                         pConstrtCircleArc.ConstructCircle(m_pCircleCenter, m_dCircleRadius, False)
                         pArc = pConstrtCircleArc
                         Ret = DrawPolyCurve(pArc)
+                        m_bUseKeyInCenter = False
                     End If
                 Case Keys.D
                     ' D switches back to drag mode: the radius is taken from the drag distance
@@ -655,6 +656,7 @@ Public NotInheritable Class ETDrawCircle
         Dim bIfAddOverPolygon As Boolean
         Dim pApplication As IApplication
         Dim pTopo As ITopologicalOperator2
+        Dim bOperationStarted As Boolean
 
         'Check for errors during sketch generation
         Try
@@ -751,6 +753,7 @@ Public NotInheritable Class ETDrawCircle
             iFieldID = LayerTools.ET_CheckCreateAreaField(pPolygon, iFeatureClass, pSpaRef, "AREA")
             ' Create the new shape for fc
             m_pEditor.StartOperation()
+            bOperationStarted = True
             bIfAddOverPolygon = SettingsModule.Settings.AddressOver
             If m_bIsPolygonLayer Then
                 DrawPolyCurve = GeometryEditTools.ET_AddPolygon(pFeatLayer, pPolygon, iPriority, pInvalidArea)
@@ -758,6 +761,7 @@ Public NotInheritable Class ETDrawCircle
                 DrawPolyCurve = GeometryEditTools.ET_PolygonAsPolyline(pFeatLayer, pPolygon, pInvalidArea, iFieldID, pIgnorePriority, cPoly, bIfAddOverPolygon)
             End If
             m_pEditor.StopOperation("Draw Circle")
+            bOperationStarted = False
 
             TableWindowHelper.ET_RefreshTable(pFeatLayer) 'refresh the table after drawing an element
 
@@ -768,6 +772,7 @@ Public NotInheritable Class ETDrawCircle
             MsgBox("Error Code: " & Err.Number & " - " & Err.Description & _
                        " - " & Err.Source & vbCrLf & _
                        "Failed to add polygon!" & ErrorLine)
+            If bOperationStarted Then m_pEditor.AbortOperation()
             DrawPolyCurve = False
         Finally
             ComHelper.ET_ReleaseObject(pMxDoc)
