@@ -198,6 +198,8 @@ Public NotInheritable Class ETDrawVertices2
             pActiveView.Refresh()
 
         Catch ex As System.Exception
+            m_DrawingEnabled1 = False
+            Dim result As MsgBoxResult = MsgBox("An unexpected error has occurred." & vbNewLine & "Error Number. " & Err.Number & vbNewLine & Err.Description & vbNewLine & Err.Source & vbNewLine & "OnClick", MsgBoxStyle.OkOnly)
         Finally
             ComHelper.ET_ReleaseObject(pMxDoc)
             ComHelper.ET_ReleaseObject(pActiveView)
