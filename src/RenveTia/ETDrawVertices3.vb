@@ -293,7 +293,10 @@ Public NotInheritable Class ETDrawVertices3
 
       Exit Sub
     Catch ex As Exception
-      ' Errors are not reported here, and m_Checked keeps the value it was flipped to.
+      ' Errors are reported here, and m_Checked goes back to its value before the click.
+      m_Checked = Not m_Checked
+      MsgBox("Error: " & Err.Number & " " & Err.Description & " " & Err.Source & _
+             " Exit Sub ")
       Exit Sub
     Finally
       ComHelper.ET_ReleaseObject(m_Document)
@@ -357,7 +360,7 @@ Public NotInheritable Class ETDrawVertices3
           Case "diamond"
             m_pSimpleMarkerSymbol.Style = esriSimpleMarkerStyle.esriSMSDiamond
           Case "X"
-            m_pSimpleMarkerSymbol.Style = esriSimpleMarkerStyle.esriSMSCross
+            m_pSimpleMarkerSymbol.Style = esriSimpleMarkerStyle.esriSMSX
         End Select
 
 
