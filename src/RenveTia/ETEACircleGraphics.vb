@@ -287,7 +287,7 @@ Public NotInheritable Class ETEACircleGraphics
       m_Document = pDoc
       m_Map = m_Document.FocusMap
       m_ActiveView = CType(m_Map, IActiveView)
-      Dim mstrBaseLayer As String = AppState.m_frmBaseMap.uciNavigationBaseLayer.Text
+      Dim mstrBaseLayer As String = Trim(AppState.m_frmBaseMap.uciNavigationBaseLayer.Text)
       Dim pModel As String = AppState.m_frmBaseMap.uciNavigationModel.Text
       m_FeatureLayer = LayerTools.ET_GetLayer(mstrBaseLayer)
 
@@ -337,8 +337,8 @@ Public NotInheritable Class ETEACircleGraphics
     Finally
       ' Released in Finally so early exits and errors still free the cursor and the map
       ' references.
-      ComHelper.ET_ReleaseObject(m_Document)
-      ComHelper.ET_ReleaseObject(m_Map)
+      m_Document = Nothing
+      m_Map = Nothing
       ComHelper.ET_ReleaseObject(m_FeatureCursor)
 
       m_ActiveView = Nothing
