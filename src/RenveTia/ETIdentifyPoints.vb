@@ -574,7 +574,7 @@ Public NotInheritable Class ETIdentifyPoints
 
         Dim reference As Double
         Dim pFeature As IFeature
-        Dim pFeatureCursor As IFeatureCursor
+        Dim pFeatureCursor As IFeatureCursor = Nothing
         Dim pPLine As IPolyline
         Dim pTopoOper As ITopologicalOperator
         Dim pInvalidArea As IInvalidArea
@@ -678,6 +678,8 @@ Public NotInheritable Class ETIdentifyPoints
 
             ' Every failure ends here, including a missing grid row or a shape that is not a line.
             Dim beeNetMsg As MsgBoxResult = MsgBox(Err.Description & c1("error.suffix"), MsgBoxStyle.OkOnly)
+        Finally
+            ComHelper.ET_ReleaseObject(pFeatureCursor)
         End Try
     End Sub
 
