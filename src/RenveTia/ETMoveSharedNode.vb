@@ -269,6 +269,7 @@ Public NotInheritable Class ETMoveSharedNode
 
         ' A second XOR draw at the same point erases the snap agent left on screen.
         cmdEditor.InvertAgent(currentPoint, 0)
+        Bln = False
 
         Deactivate = True
     End Function
@@ -362,6 +363,10 @@ Public NotInheritable Class ETMoveSharedNode
                 ' The recorded features are kept for OnMouseUp. The same press-and-search runs on
                 ' both presses, so the list reflects what lies under the second press.
                 pDragPointDic = dicOID_Noinitial
+                interiorPt.SpatialReference = pSpatialReference
+                interiorPt.Project(pMap.SpatialReference)
+                CType(multiSharedPts, IGeometry).SpatialReference = pSpatialReference
+                CType(multiSharedPts, IGeometry).Project(pMap.SpatialReference)
 
                 ' The first press on a node only places the anchor, at the node found by the
                 ' search rather than at the raw click point.
@@ -483,6 +488,7 @@ Public NotInheritable Class ETMoveSharedNode
         pCurrentFeatureCursor = Nothing
         pMap = Nothing
         Dim pActiveView As IActiveView
+        Dim blnInOperation As Boolean = False
         Try
             isIniting = False
             Dim pApp As IApplication
@@ -496,9 +502,9 @@ Public NotInheritable Class ETMoveSharedNode
             pTargetFC = pTargetLayer.FeatureClass
             pGeoDataset = CType(pTargetFC, IGeoDataset)
             pSpatialReference = pGeoDataset.SpatialReference
-            ' pPoint is the same object as currentPoint, so projecting it also changes
-            ' currentPoint. The next mouse move replaces currentPoint with a fresh map point.
-            pPoint = currentPoint
+            ' pPoint is a copy of currentPoint, so projecting it leaves currentPoint in map
+            ' coordinates. The next mouse move replaces currentPoint with a fresh map point.
+            pPoint = CType(CType(currentPoint, IClone).Clone(), IPoint)
             pPoint.SpatialReference = pMap.SpatialReference
             pPoint.Project(pSpatialReference) '投影至当前图层所在的空间参考系
             If blnMovingVertex Then
@@ -506,6 +512,7 @@ Public NotInheritable Class ETMoveSharedNode
                 ' Start and stop bracket all feature updates, so moving the shared node is one
                 ' undo step however many features change.
                 cmdEditor.StartOperation()
+                blnInOperation = True
 
 
                 If Me.m_bIsPolygon Then
@@ -515,6 +522,7 @@ Public NotInheritable Class ETMoveSharedNode
                 End If
 
                 cmdEditor.StopOperation(EmbeddedResources.GetString(59389))
+                blnInOperation = False
                 TableWindowHelper.ET_RefreshTable(pTargetLayer)
                 blnMovingVertex = False
                 isMovingVertex = False
@@ -531,6 +539,7 @@ Public NotInheritable Class ETMoveSharedNode
             End If
             pMxDoc.ActiveView.Refresh()
         Catch ex As Exception
+            If blnInOperation Then cmdEditor.AbortOperation()
             Dim pErrMsg As MsgBoxResult = MsgBox("功能类：" & CType(Err.Number, String) & "  " & "错误描述：" & Err.Description & "  " & "在组件：" & Err.Source & "发生。" & Chr(13) & _
                        "鼠标抬起操作失败！")
         Finally
