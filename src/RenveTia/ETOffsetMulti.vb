@@ -299,6 +299,7 @@ ProgId("RenveTia.ETOffsetMulti")> Public NotInheritable Class ETOffsetMulti
         Dim loc_Status As Boolean
         Dim bEditorChecked As Boolean
         Dim bIsMultiFeatureConv As Boolean
+        Dim bOperationOpen As Boolean = False
         Dim dOffDist As Double
         Dim lngSel As Long
         Dim pEditLayers As IEditLayers
@@ -452,6 +453,7 @@ ProgId("RenveTia.ETOffsetMulti")> Public NotInheritable Class ETOffsetMulti
             i = 4
             ' start edit operation
             g_pEditor.StartOperation()
+            bOperationOpen = True
 
             i = 41
             ' The end of the drag, already projected into the layer's reference, is passed along
@@ -462,6 +464,7 @@ ProgId("RenveTia.ETOffsetMulti")> Public NotInheritable Class ETOffsetMulti
 
             i = 42
             g_pEditor.StopOperation("Offset Multi")
+            bOperationOpen = False
 
             ' refresh attribute table
             TableWindowHelper.ET_RefreshTable(pEditFeatureLayer)
@@ -472,6 +475,10 @@ ProgId("RenveTia.ETOffsetMulti")> Public NotInheritable Class ETOffsetMulti
             pInvalidArea.Invalidate(-2)
 
         Catch
+            If bOperationOpen Then
+                g_pEditor.AbortOperation()
+                bOperationOpen = False
+            End If
             MsgBox("Error Num: " & Err.Number & " " _
                 & Err.Description & vbCrLf & Err.Source & Chr(13) _
                 & "Main" & Chr(13) & i)
