@@ -71,8 +71,8 @@ Public Class IdentifyTests
     Public Sub PolygonShapeStatistics()
         Dim map = Setup(esriGeometryType.esriGeometryPolygon, Square(0, 0, 10))
         Dim grid = Identify(New ETPolygonCharacteristics(), map, 5, 5, "[72374]", Function() AppState.infoWindow)
-        ' Perimeter, the smallest rectangle's sides, longest and shortest side, smallest and largest corner, polar moment of inertia, rectangle.
-        Assert.Equal({"1", FormatNumber(40, 4), FormatNumber(10, 4), FormatNumber(10, 4), FormatNumber(10, 4), FormatNumber(10, 4), "90", "90"}, grid.Take(8))
+        ' Area, the smallest rectangle's sides, longest and shortest side, smallest and largest corner, polar moment of inertia, rectangle.
+        Assert.Equal({"1", FormatNumber(100, 4), FormatNumber(10, 4), FormatNumber(10, 4), FormatNumber(10, 4), FormatNumber(10, 4), "90", "90"}, grid.Take(8))
         Assert.Equal(10000 / 6, CDbl(grid(8)), 6)
         Assert.Equal("True", grid(9))
     End Sub

@@ -366,6 +366,7 @@ Public NotInheritable Class ETPolygonCharacteristics
             ' Only the first feature the cursor returns is reported, even if the tolerance box
             ' covers several.
             Dim pFeature As IFeature = pFeatureCursor.NextFeature
+            ComHelper.ET_ReleaseObject(pFeatureCursor)
             Dim pPolygon, poly As IPolygon
             If Not pFeature Is Nothing Then
                 pPolygon = pFeature.Shape
@@ -373,7 +374,7 @@ Public NotInheritable Class ETPolygonCharacteristics
                 poly = GeometryHelpers.cGTCur(pPolygon, EmbeddedResources.GetText(18149), d, di)
                 Dim RectLong As Double = SegmentHelpers.ClGetLongestSide(pPolygon)
                 Dim RectShort As Double = SegmentHelpers.ClGetShortestSide(pPolygon)
-                Dim RectArea As Double = pPolygon.Length
+                Dim RectArea As Double = CType(pPolygon, IArea).Area
 
                 Dim pPColl As IGeometryCollection = pPolygon
                 Dim isRect As Boolean = SegmentHelpers.IsRectangle(pPolygon)
