@@ -423,7 +423,7 @@ Namespace RenveTia
             Dim dAzimut, dDistance As Double
             Dim pToPoint As IPoint
             Dim pFeature As IFeature
-            Dim pFeatureCursor As IFeatureCursor
+            Dim pFeatureCursor As IFeatureCursor = Nothing
             Dim pGeometryCollection As IGeometryCollection
             Dim Line As ILine
             Dim pPolyline As IPolyline
@@ -516,6 +516,8 @@ Namespace RenveTia
             Catch ex As Exception
                 MsgBox(Err.Description & EmbeddedResources.ET_LocalizeMessage(500), MsgBoxStyle.OkOnly)
 
+            Finally
+                ComHelper.ET_ReleaseObject(pFeatureCursor)
             End Try
 
         End Sub
