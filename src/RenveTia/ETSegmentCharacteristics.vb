@@ -549,6 +549,8 @@ Public NotInheritable Class ETSegmentCharacteristics : Inherits ESRI.ArcGIS.ADF.
             End If
         Catch e As Exception
             Dim ioResponse As MsgBoxResult = MsgBox(Err.Description & ET_ErrorMsgs(500))
+        Finally
+            ComHelper.ET_ReleaseObject(pFeatCursor)
         End Try
     End Sub
 
@@ -584,6 +586,7 @@ Public NotInheritable Class ETSegmentCharacteristics : Inherits ESRI.ArcGIS.ADF.
                 Else
                     If Not AppState.ET_frmSegmentCharacteristics Is Nothing Then
                         AppState.ET_frmSegmentCharacteristics.Close()
+                        AppState.ET_frmSegmentCharacteristics = Nothing
                     End If
                     If AppState.ET_frmSegmentCharacteristics Is Nothing Then
                         AppState.ET_frmSegmentCharacteristics = New IdentifyForm
