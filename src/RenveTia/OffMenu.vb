@@ -35,7 +35,7 @@ Public NotInheritable Class OffMenu
     <ComRegisterFunction()> _
     Public Shared Sub RegisterFunction(ByVal registerType As Type)
         'Required for ArcGIS Component Category Registrar support
-        Dim sKey As String = String.Format("CLSID\{0}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
 
         'Register
         MxCommandBars.Register(sKey)
@@ -43,7 +43,7 @@ Public NotInheritable Class OffMenu
     <ComVisible(False), ComUnregisterFunction()> _
     Public Shared Sub UnregisterFunction(ByVal registerType As Type)
         'Required for ArcGIS Component Category Registrar support
-        Dim sKey As String = String.Format("CLSID\{0}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
 
         'Unregister
         MxCommandBars.Unregister(sKey)
