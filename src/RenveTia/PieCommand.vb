@@ -134,6 +134,8 @@ End Sub
             Circle_Segment.Value = "{5BCC3FC1-6ED6-40DC-A5B0-9C982ECFCAB6}"
             TrimDangleEnd.Value = "{B3764802-AE29-4316-A076-F46AD20A97A7}"
             Add_Vertex.Value = "{21669986-52FD-4CCB-8CB4-1E996CBF09C5}"
+            ' Exits before any tool is deleted when the updates anchor is not on the toolbar.
+            If m_pCommandBar.Find(updates) Is Nothing Then Exit Sub
             'delete default polygon commands from toolbar
             pCmdItem = m_pCommandBar.Find(newfeature)
             ' Each tool is deleted only if present. Repeated clicks, or switching between circle,
@@ -161,9 +163,8 @@ End Sub
 
             'add circle- segment to toolbar
             Dim pctmItem = m_pCommandBar.Find(updates)
-            ' The index is read after all deletions, so it counts only the items that remain. If
-            ' updates is missing, this throws into the catch below and the removed tools are not
-            ' restored.
+            ' The index is read after all deletions, so it counts only the items that remain.
+            ' updates was confirmed present before the deletions.
             deleted = pctmItem.Index
             ' Inserting at the anchor's index places the pie tool directly before updates.
             m_pCommandBar.Add(Circle_Segment, deleted)
