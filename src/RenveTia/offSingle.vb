@@ -38,14 +38,14 @@ Inherits BaseCommand
     ''' </summary>
     <ComRegisterFunction(), ComVisibleAttribute(False)> _
     Public Shared Sub RegisterFunction(ByVal registerType As Type)
-        Dim sKey As String = String.Format("CLSID\{0}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
 
         'Register
         MxCommands.Register(sKey)
     End Sub
     <ComUnregisterFunction(), ComVisibleAttribute(False)> _
     Public Shared Sub UnregisterFunction(ByVal registerType As Type)
-        Dim sKey As String = String.Format("CLSID\{0}", registerType.GUID)
+        Dim sKey As String = String.Format("HKEY_CLASSES_ROOT\CLSID\{{{0}}}", registerType.GUID)
     
         'Unregister
         MxCommands.Unregister(sKey)
@@ -124,6 +124,8 @@ Inherits BaseCommand
             pF15CmdUID.Value = GeometryTools.EmbeddedResources.GetString(29954)
 
             Dim pCmdItem As ICommandItem
+            ' Without the reference button there is nowhere to place the tool, so the bar is left as is.
+            If pCmdBar.Find(pF2CmdUID, False) Is Nothing Then Exit Sub
             ' All three offset tool items are removed first, so after the add only one of them is
             ' on the bar, whichever was shown before.
             pCmdItem = pCmdBar.Find(pF13CmdUID, False)
@@ -150,8 +152,7 @@ Inherits BaseCommand
 
 
             pPrevCmdItem1 = pCmdBar.Find(pF2CmdUID, False)
-            ' If the reference button (resource 29815) is not on the bar, this throws and ends in
-            ' the message box, leaving the bar with no offset tool at all.
+            ' The reference button (resource 29815) was confirmed present before any removal.
             nPrevIndex1 = pPrevCmdItem1.Index
 
             ' Adding at the reference button's index places the new tool next to it.
