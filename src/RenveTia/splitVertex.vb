@@ -171,10 +171,10 @@ Public NotInheritable Class splitVertex
             position = ci_spe.Index
             '
             l_op = 32
-            ' Inserting at the item_sptyp index places item_spmid just before item_sptyp.
-            v_command_bar_et.Add(cmd_spmid_uid, position)
+            ' Inserting at the item_sptyp index places item_spver just before item_sptyp.
+            v_command_bar_et.Add(cmd_spver_uid, position)
             Dim ci_sp As ICommandItem
-            ci_sp = v_command_bar_et.Find(cmd_spmid_uid)
+            ci_sp = v_command_bar_et.Find(cmd_spver_uid)
             l_op = 33
             If ci_sp Is Nothing Then Exit Sub
             l_op = 34
