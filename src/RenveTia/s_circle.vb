@@ -127,6 +127,8 @@ Public NotInheritable Class s_circle
             Circle_Segment.Value = "{5BCC3FC1-6ED6-40DC-A5B0-9C982ECFCAB6}"
             TrimDangleEnd.Value = "{B3764802-AE29-4316-A076-F46AD20A97A7}"
             Add_Vertex.Value = "{21669986-52FD-4CCB-8CB4-1E996CBF09C5}"
+            ' Exits before any tool is deleted when the updates anchor is not on the toolbar.
+            If m_pCommandBar.Find(updates) Is Nothing Then Exit Sub
             'delete default polygon commands from toolbar
             pCmdItem = m_pCommandBar.Find(newfeature)
             ' Each tool is removed only if found, so the bar never ends up with two circle-type
@@ -154,8 +156,8 @@ Public NotInheritable Class s_circle
 
             'add circle to toolbar
             Dim pctmItem = m_pCommandBar.Find(updates)
-            ' The anchor index is read after the deletions. If updates is missing, the exception
-            ' is caught below.
+            ' The anchor index is read after the deletions. updates was confirmed present before
+            ' the deletions.
             deleted = pctmItem.Index
             ' Places the circle tool immediately before updates.
             m_pCommandBar.Add(Circle, deleted)

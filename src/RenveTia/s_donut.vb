@@ -129,6 +129,8 @@ End Sub
             Circle_Segment.Value = "{5BCC3FC1-6ED6-40DC-A5B0-9C982ECFCAB6}"
             TrimDangleEnd.Value = "{B3764802-AE29-4316-A076-F46AD20A97A7}"
             Add_Vertex.Value = "{21669986-52FD-4CCB-8CB4-1E996CBF09C5}"
+            ' Exits before any tool is deleted when the updates anchor is not on the toolbar.
+            If m_pCommandBar.Find(updates) Is Nothing Then Exit Sub
             'delete default polygon commands from toolbar
             pCmdItem = m_pCommandBar.Find(newfeature)
             ' Clearing all three circle tools first means only one of them is on the bar after any
@@ -155,8 +157,8 @@ End Sub
             pCmdBar = TryCast(m_pCommandBar.Find(updates), ICommandBar)
             'add circle donut to toolbar
             Dim pctmItem = m_pCommandBar.Find(updates)
-            ' The index is taken after the deletions. A missing updates item makes this throw, and
-            ' the catch reports it.
+            ' The index is taken after the deletions. updates was confirmed present before the
+            ' deletions.
             deleted = pctmItem.Index
             ' The donut tool is inserted just before the anchor.
             m_pCommandBar.Add(Circle_Donut, deleted)
