@@ -126,6 +126,9 @@ Inherits BaseCommand
             Dim pF15CmdUID As UID = New UID
             pF15CmdUID.Value = GeometryTools.EmbeddedResources.GetString(29954)
 
+            ' Without the reference button there is nowhere to place the tool, so leave the bar as it is.
+            If pCmdBar.Find(pF2CmdUID, False) Is Nothing Then Exit Sub
+
             Dim pCmdItem As ICommandItem
             ' All three offset tool items are removed first, so after the add only one of them is
             ' on the bar, whichever was shown before.
@@ -153,8 +156,7 @@ Inherits BaseCommand
 
 
             pPrevCmdItem1 = pCmdBar.Find(pF2CmdUID, False)
-            ' If the reference button (resource 29815) is not on the bar, this throws and ends in
-            ' the message box, leaving the bar with no offset tool at all.
+            ' The reference button (resource 29815) was confirmed on the bar before the removals.
             nPrevIndex1 = pPrevCmdItem1.Index
 
             ' Adding at the reference button's index places the new tool next to it.
