@@ -236,6 +236,7 @@ Public NotInheritable Class ETSplitPolygonByArea
         Dim pInvalidArea As IInvalidArea
         Dim Rb As IRubberBand
         Dim checktemp As String = String.Empty
+        Dim bOperationOpen As Boolean = False
         Try
             ' The dialog is created if missing, because its fields are read further down on every
             ' click.
@@ -365,10 +366,12 @@ Public NotInheritable Class ETSplitPolygonByArea
                 If Not pt1 Is Nothing Then
                     ' The split runs inside one edit operation, so a single undo reverts it.
                     m_pEditor.StartOperation()
+                    bOperationOpen = True
                     pSplitDone = GeometryEditTools2.ET_SplitPolygon2(pFeatureLayer, pFeature.OID, pt1, pInvalidArea, AppState.hostApplication)
                     ' -2 invalidates all screen caches so the new parts are redrawn.
                     pInvalidArea.Invalidate(-2)
                     m_pEditor.StopOperation("提取特殊面")
+                    bOperationOpen = False
                     Call TableWindowHelper.ET_RefreshTable(pFeatureLayer)
                 End If
 
@@ -388,6 +391,7 @@ Public NotInheritable Class ETSplitPolygonByArea
             Exit Sub
 
         Catch ex As Exception
+            If bOperationOpen Then m_pEditor.AbortOperation()
             Dim x3 As MsgBoxResult = MsgBox(("Error " & Err.Number & " : " & Err.Description & "  from " & Err.Source) & vbLf & "提取特殊面 in Line " & CStr(lineNo), vbOKOnly, Nothing)
             Exit Sub
         Finally
