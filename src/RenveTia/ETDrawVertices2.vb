@@ -257,7 +257,7 @@ Public NotInheritable Class ETDrawVertices2
 
 
                     Case "X"
-                        pMarkerSymbol.Style = esriSimpleMarkerStyle.esriSMSCross
+                        pMarkerSymbol.Style = esriSimpleMarkerStyle.esriSMSX
                 End Select
 
                 barinepotreben = SettingsModule.Settings.VertexSize2
