@@ -942,8 +942,8 @@ NextRecord:
             Msg = MsgBox(Err().Description & "=>Function:ET_EACircleGraphics:" & CStr(lTmp))
             ET_EACircleGraphics = False
         Finally
-            ComHelper.ET_ReleaseObject(pMxDoc)
-            ComHelper.ET_ReleaseObject(pMap)
+            pMxDoc = Nothing
+            pMap = Nothing
         End Try
     End Function
 
