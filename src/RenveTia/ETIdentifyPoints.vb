@@ -744,7 +744,7 @@ Public NotInheritable Class ETIdentifyPoints
 
             ' handle the form, and if it does not exist and we have a good selected layer
             ' allow user to click on a feature to display attributes
-            If Not AppState.g_pListNotices Is Nothing Then AppState.g_pListNotices.Close()
+            If Not AppState.g_pListNotices Is Nothing Then AppState.g_pListNotices.Close() : AppState.g_pListNotices = Nothing
             If AppState.g_pListNotices Is Nothing Then
                 ' create our list box form
                 AppState.g_pListNotices = New IdentifyForm

@@ -588,6 +588,7 @@ Public NotInheritable Class ETPolygonCharacteristics
             End If
             If Not AppState.infoWindow Is Nothing Then
                 AppState.infoWindow.Close()
+                AppState.infoWindow = Nothing
             End If
             If AppState.infoWindow Is Nothing Then
                 AppState.infoWindow = New IdentifyForm

@@ -731,12 +731,12 @@ Namespace RenveTia
 
                 End If
 
-                ' Closing a form shown with Show disposes it but leaves the reference set.
-                ' RenveTiaTracer's disposed check is what replaces it on the next click.
+                ' Closing a form shown with Show disposes it, so the reference is cleared and a
+                ' new window is built below.
                 If AppState.ET_Win IsNot Nothing Then
                     AppState.ET_Win.Close()
+                    AppState.ET_Win = Nothing
                 End If
-                ' A new window is built here only when none has ever been assigned.
                 If AppState.ET_Win Is Nothing Then
 
                     AppState.ET_Win = New IdentifyForm
