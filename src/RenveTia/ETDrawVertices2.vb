@@ -198,6 +198,8 @@ Public NotInheritable Class ETDrawVertices2
             pActiveView.Refresh()
 
         Catch ex As System.Exception
+            m_DrawingEnabled1 = False
+            Dim result As MsgBoxResult = MsgBox("An unexpected error has occurred." & vbNewLine & "Error Number. " & Err.Number & vbNewLine & Err.Description & vbNewLine & Err.Source & vbNewLine & "OnClick", MsgBoxStyle.OkOnly)
         Finally
             ComHelper.ET_ReleaseObject(pMxDoc)
             ComHelper.ET_ReleaseObject(pActiveView)
@@ -255,7 +257,7 @@ Public NotInheritable Class ETDrawVertices2
 
 
                     Case "X"
-                        pMarkerSymbol.Style = esriSimpleMarkerStyle.esriSMSCross
+                        pMarkerSymbol.Style = esriSimpleMarkerStyle.esriSMSX
                 End Select
 
                 barinepotreben = SettingsModule.Settings.VertexSize2
