@@ -767,7 +767,7 @@ Public NotInheritable Class ETDrawCircle
 
             'add invalid area to display and refresh
             pInvalidArea.Display = m_pEditor.Display
-            pInvalidArea.Invalidate(-2)
+            pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
         Catch ex As Exception
             MsgBox("Error Code: " & Err.Number & " - " & Err.Description & _
                        " - " & Err.Source & vbCrLf & _

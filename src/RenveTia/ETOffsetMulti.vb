@@ -472,7 +472,7 @@ ProgId("RenveTia.ETOffsetMulti")> Public NotInheritable Class ETOffsetMulti
             i = 5
             ' The invalid area was handed to the offset routine to collect changed extents and is
             ' redrawn only after the operation ends.
-            pInvalidArea.Invalidate(-2)
+            pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
 
         Catch
             If bOperationOpen Then

@@ -368,8 +368,7 @@ Public NotInheritable Class ETSplitPolygonByArea
                     m_pEditor.StartOperation()
                     bOperationOpen = True
                     pSplitDone = GeometryEditTools2.ET_SplitPolygon2(pFeatureLayer, pFeature.OID, pt1, pInvalidArea, AppState.hostApplication)
-                    ' -2 invalidates all screen caches so the new parts are redrawn.
-                    pInvalidArea.Invalidate(-2)
+                    pInvalidArea.Invalidate(esriScreenCache.esriAllScreenCaches)
                     m_pEditor.StopOperation("提取特殊面")
                     bOperationOpen = False
                     Call TableWindowHelper.ET_RefreshTable(pFeatureLayer)
