@@ -365,7 +365,7 @@ Public NotInheritable Class ETSegmentCharacteristics : Inherits ESRI.ArcGIS.ADF.
         Dim nArcCenter As Double
         Dim nArcChord As Double
         Dim nArcRadius As Double
-        Dim nArcLength As Double
+        Dim nBearing As Double
         Dim nArcDelta As Double
         Dim bClockwise As Boolean
         Dim nX As Double
@@ -439,15 +439,15 @@ Public NotInheritable Class ETSegmentCharacteristics : Inherits ESRI.ArcGIS.ADF.
                         ' segments, and an elliptic arc leaves it unchanged.
                         AppState.m_OKtoTrackPoly = True
 
-                        bClockwise = CogoTools.ET_GetArcParameters(pSegment, nArcLength, nArcRadius, nArcDelta, nArcMid, nArcCenter, nArcChord, sDirection)
+                        bClockwise = CogoTools.ET_GetArcParameters(pSegment, nBearing, nArcRadius, nArcDelta, nArcMid, nArcCenter, nArcChord, sDirection)
 
                         sCurve = ET_ErrorMsgs(72834)
                         ' Values are rounded to 4 places to match the FormatNumber precision used
                         ' in the grid.
                         nArcRadius = Math.Round(nArcRadius, 4)
                         nArcDelta = Math.Round(nArcDelta, 4)
-                        nArcLength = Math.Round(nArcLength, 4)
-                        sBearing = CogoTools.ET_ConvertDecimalDegreesToDMS(nArcLength, ET_ErrorMsgs(15529), ET_ErrorMsgs(15642), 4)
+                        nBearing = Math.Round(nBearing, 4)
+                        sBearing = CogoTools.ET_ConvertDecimalDegreesToDMS(nBearing, ET_ErrorMsgs(15529), ET_ErrorMsgs(15642), 4)
                     Else
                         Dim pElliptic As IEllipticArc = TryCast(pSegment, IEllipticArc)
                         If pElliptic IsNot Nothing Then
@@ -462,12 +462,11 @@ Public NotInheritable Class ETSegmentCharacteristics : Inherits ESRI.ArcGIS.ADF.
                             sCurve = ET_ErrorMsgs(72859)
                         Else
                             AppState.m_OKtoTrackPoly = False
-                            ' For a straight segment, nArcLength carries the bearing passed to the
-                            ' DMS conversion, and nArcRadius carries the segment length. Both
-                            ' reach the grid through the Case Else branch.
-                            nArcLength = Math.Round(ComHelper.ET_getBearingFromSegment(pSegment), 4)
+                            ' For a straight segment, nArcRadius carries the segment length. It and
+                            ' the bearing reach the grid through the Case Else branch.
+                            nBearing = Math.Round(ComHelper.ET_getBearingFromSegment(pSegment), 4)
                             nArcRadius = Math.Round(pSegment.Length, 4)
-                            sBearing = CogoTools.ET_ConvertDecimalDegreesToDMS(nArcLength, ET_ErrorMsgs(15529), ET_ErrorMsgs(15642), 4)
+                            sBearing = CogoTools.ET_ConvertDecimalDegreesToDMS(nBearing, ET_ErrorMsgs(15529), ET_ErrorMsgs(15642), 4)
                             sCurve = ET_ErrorMsgs(5611)
                         End If
                     End If
