@@ -11,7 +11,7 @@ Public Class clsTopPnt
     Protected _y As Double
     Protected _type As Int16
     '0 = no special significance
-    '1 = segment terminal node
+    '1 = centre of a counter-clockwise arc, 2 = centre of a clockwise arc (TopPntType)
 
     Sub New(ByVal xCoor As Double, _
             ByVal yCoor As Double, _
