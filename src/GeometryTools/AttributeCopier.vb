@@ -535,8 +535,8 @@ Namespace GeometryTools
             Dim fieldIndex As Integer
             Dim pField As IField
             Dim isValueValid As Boolean
-            Dim pWorkspaceEdit As IWorkspaceEdit = Nothing
-            Dim sWorkSpaceName As String = ""
+            Dim pOpenWSE As IWorkspaceEdit = Nothing
+            Dim bOpOpen As Boolean = False
 
             Try
                 ' The area is written only when ET_CalculateArea returns True and ET_FieldExist
@@ -609,8 +609,10 @@ Namespace GeometryTools
 19:
                 Next key
                 '更新
+                Dim pWorkspaceEdit As IWorkspaceEdit
                 Dim pWorkspace As IWorkspace
 
+                Dim sWorkSpaceName As String
                 sWorkSpaceName = ""
 2:              pWorkspace = LayerTools.GetWorkSpace(pTargetFClass, sWorkSpaceName)
 
@@ -622,7 +624,9 @@ Namespace GeometryTools
                     ' feature.
                     If sWorkSpaceName <> "ArcCatalog" Then
                         pWorkspaceEdit.StartEditing(True)
+                        pOpenWSE = pWorkspaceEdit
                         pWorkspaceEdit.StartEditOperation()
+                        bOpOpen = True
                     End If
                 End If
 
@@ -630,7 +634,9 @@ Namespace GeometryTools
 5:              If bEditing = False Then
                     If sWorkSpaceName <> "ArcCatalog" Then
                         pWorkspaceEdit.StopEditOperation()
+                        bOpOpen = False
                         pWorkspaceEdit.StopEditing(True)
+                        pOpenWSE = Nothing
                     End If
                 End If
 
@@ -640,13 +646,9 @@ Namespace GeometryTools
                 ' Erl gives the last numeric label passed before the error, e.g. 4 if
                 ' UpdateFeature threw.
                 MsgBox(Err.Description & "at line:" & Erl())
-                If Not bEditing AndAlso sWorkSpaceName <> "ArcCatalog" AndAlso Not pWorkspaceEdit Is Nothing Then
-                    If pWorkspaceEdit.IsBeingEdited() Then
-                        If TypeOf pWorkspaceEdit Is IWorkspaceEdit2 AndAlso CType(pWorkspaceEdit, IWorkspaceEdit2).IsInEditOperation Then
-                            pWorkspaceEdit.AbortEditOperation()
-                        End If
-                        pWorkspaceEdit.StopEditing(False)
-                    End If
+                If Not pOpenWSE Is Nothing Then
+                    If bOpOpen Then pOpenWSE.AbortEditOperation()
+                    pOpenWSE.StopEditing(False)
                 End If
                 ET_UpdateAttributes = False
                 Exit Function

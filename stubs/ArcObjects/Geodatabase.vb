@@ -340,13 +340,9 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function IsBeingEdited() As Boolean
     End Interface
 
-    Public Interface IWorkspaceEdit2
-        ReadOnly Property IsInEditOperation As Boolean
-    End Interface
-
     ''' <summary>A workspace holding feature classes; an edit session snapshots them and an aborted operation or a discarded session puts them back.</summary>
     Public Class Workspace
-        Implements IWorkspace, IWorkspaceEdit, IWorkspaceEdit2
+        Implements IWorkspace, IWorkspaceEdit
         Private ReadOnly m_classes As New List(Of FeatureClass)
         Private m_editing As Boolean
         Private m_sessionStart As List(Of Dictionary(Of Integer, Feature))
@@ -369,7 +365,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property IsInOperation As Boolean Implements IWorkspaceEdit2.IsInEditOperation
+        Public ReadOnly Property IsInOperation As Boolean
             Get
                 Return m_operationStart IsNot Nothing
             End Get
