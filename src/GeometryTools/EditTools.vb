@@ -22,10 +22,10 @@ Namespace GeometryTools
                                      ByVal bSplit As Boolean, ByVal bOver As Boolean, _
                                      ByVal pApp As IApplication) As Boolean
             'Purpose:       Extend and Connect polyline features to previous ones
-            'use the start and endpoints to compute the angle the polyline is to be extended.
+            'use the start and endpoints to compute how far the polyline is to be extended.
             Dim bHasMDef As Boolean, bHasZDef As Boolean
             Dim bSearch, bExtFraction As Boolean
-            Dim dAngle As Double
+            Dim dLength As Double
             Dim retVal As MsgBoxResult
             Dim bRet, bproject As Boolean
             Dim pNFeature As IFeature
@@ -58,9 +58,9 @@ Namespace GeometryTools
                 End If
                 'get Z and/or M parameters if available
                 LayerTools.ET_LayerHasZM(pFLayer, bHasZDef, bHasMDef)
-                ' dAngle is passed as the length argument of QueryTangent below, so it sets how
-                ' far the extension line reaches.
-                dAngle = GeometryHelpers.ET_GetAngle(pStartPoint, pEndPoint)
+                ' dLength, the distance from pStartPoint to pEndPoint, is the length of the
+                ' tangent below, so it sets how far the extension line reaches.
+                dLength = GeometryFunctions.ET_Dist1(pStartPoint.X, pStartPoint.Y, pEndPoint.X, pEndPoint.Y)
                 'for starters a feature is returned, get it's shape
                 pFeature1 = pFeatureCursor.NextFeature
                 ' Only the first feature is processed. The cursor must return one, or the call
@@ -91,14 +91,14 @@ Namespace GeometryTools
                 Dim pStartPt As IPoint = pPolyline1.FromPoint
                 Dim pEndPt As IPoint = pPolyline1.ToPoint
 
-                Dim dTargetEndLine As Double = GeometryHelpers.ET_GetAngle(pEndPt, pStartPoint)
-                Dim dTargetStartLine As Double = GeometryHelpers.ET_GetAngle(pStartPt, pStartPoint)
+                Dim dTargetEndLine As Double = GeometryFunctions.ET_Dist1(pEndPt.X, pEndPt.Y, pStartPoint.X, pStartPoint.Y)
+                Dim dTargetStartLine As Double = GeometryFunctions.ET_Dist1(pStartPt.X, pStartPt.Y, pStartPoint.X, pStartPoint.Y)
 
                 Dim pClone As IClone = pPolyline1
                 Dim pTempPolyline As IPolyline = pClone.Clone
-                ' The angles from each end toward pStartPoint decide which end gets extended. When
-                ' the start end is chosen, the copy is reversed so that its last segment lies at
-                ' the original start, and bExtFraction records that choice.
+                ' The end nearer to pStartPoint is the one extended. When the start end is chosen,
+                ' the copy is reversed so that its last segment lies at the original start, and
+                ' bExtFraction records that choice.
                 If dTargetEndLine > dTargetStartLine Then
                     pTempPolyline.ReverseOrientation()
                     bExtFraction = True
@@ -114,10 +114,10 @@ Namespace GeometryTools
                 If dTargetEndLine > dTargetStartLine Then
                     ' At ratio 1 with the To end extended, the tangent line starts at the chosen
                     ' end and points outward.
-                    pENDSegment.QueryTangent(esriSegmentExtension.esriExtendTangentAtTo, 1, True, dAngle, pExtendLine)
+                    pENDSegment.QueryTangent(esriSegmentExtension.esriExtendTangentAtTo, 1, True, dLength, pExtendLine)
                     pTempPolyline.ReverseOrientation()
                 Else
-                    pENDSegment.QueryTangent(esriSegmentExtension.esriExtendTangentAtTo, 1, True, dAngle, pExtendLine)
+                    pENDSegment.QueryTangent(esriSegmentExtension.esriExtendTangentAtTo, 1, True, dLength, pExtendLine)
                 End If
                 'we have an extended line
                 'create local polyline and add the extension segment
@@ -2175,8 +2175,8 @@ NextFeature:
                         pConstructCurve.ConstructOffset(pPolyline, dOffDist * -1, vMethod + 1)
                         pTempPolyline1 = pConstructCurve
                         If Not pTempPolyline Is Nothing Then
-                            ' Both offsets must be non-empty. Otherwise neither is inserted, and
-                            ' the warning after the loop is shown.
+                            ' Both offsets must be non-empty. Otherwise neither is inserted, the
+                            ' original is kept, and the warning after the loop is shown.
                             If Not pTempPolyline.IsEmpty And Not pTempPolyline1.IsEmpty Then
                                 pTempPolyline.SpatialReference = pMapSRef
                                 pTempPolyline.Project(pInSref)
@@ -2189,12 +2189,13 @@ NextFeature:
                                 pRefresh.Add(pTempPolyline)
                                 pRefresh.Add(pTempPolyline1)
                                 lCount = 100
+                                ' Without bCopy the original is deleted, once both offsets replace it.
+                                If bCopy = False Then
+                                    pFeature.Delete()
+                                End If
                             Else
                                 bRetVal = False
                             End If
-                        End If
-                        If bCopy = False Then
-                            pFeature.Delete()
                         End If
                     End If
 GetNextFeature:

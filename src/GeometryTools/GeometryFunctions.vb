@@ -42,6 +42,8 @@ Module GeometryFunctions
             Randomize()
 
             pRelOp = pPolygon
+            ' A polygon without area contains no point, so none is drawn.
+            If CType(pPolygon, IArea).Area = 0 Then Return New Multipoint
             pEnv = pPolygon.Envelope
             XMin = pEnv.LowerLeft.X
             YMin = pEnv.LowerLeft.Y
@@ -175,8 +177,8 @@ Module GeometryFunctions
                     pPoint = pPointColl.Point(lPC)
                     bIsNeg = ET_IsNegative_M(pPoint, False)
                     If bIsNeg = True Then
-                        ' The ratio is taken along pPoly as a whole.
-                        dRatio = GeometryHelpers.ET_PointDNM_Ratio(pPoly, pPoint, esriSegmentExtension.esriNoExtension, True, "Ratio")
+                        ' The ratio is taken along this path, between the end Ms read above.
+                        dRatio = GeometryHelpers.ET_PointDNM_Ratio(pPath, pPoint, esriSegmentExtension.esriNoExtension, True, "Ratio")
                         ' This is a linear blend: end Ms 10 and 30 at ratio 0.25 give 15.
                         dMT = dM_1 + ((dM_2 - dM_1) * dRatio)
                         pPoint.M = dMT
@@ -566,8 +568,8 @@ Module GeometryFunctions
             For i = 1 To nc - 1
 
                 dX = i / nc
-                ' sI is capped at n so Dk(sI) and Pi(sI) stay in range.
-                sI = CInt(dX * n) + 1
+                ' sI is the node interval holding dX, capped at n so Dk(sI) and Pi(sI) stay in range.
+                sI = Int(dX * n) + 1
                 If sI > n Then
                     sI = n
                 End If

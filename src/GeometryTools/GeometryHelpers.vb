@@ -18,14 +18,8 @@ Friend Module GeometryHelpers
         Return pArea.Centroid
     End Function
 
-    ''' <summary>The direction from the first point to the second, in degrees counter-clockwise from east (0 to 360).</summary>
-    Public Function ET_GetAngle(ByVal pFrom As IPoint, ByVal pTo As IPoint) As Double
-        Dim dAngle As Double = Math.Atan2(pTo.Y - pFrom.Y, pTo.X - pFrom.X) * 180 / Math.PI
-        Return If(dAngle < 0, dAngle + 360, dAngle)
-    End Function
-
     ''' <summary>How far along the line its point nearest to pPoint lies: a fraction with bAsRatio. sCaller only names the caller.</summary>
-    Public Function ET_GetSegmentPartFromPoint(ByVal pPolyline As IPolyline, ByVal pPoint As IPoint, ByVal eExtension As esriSegmentExtension, ByVal bAsRatio As Boolean, ByVal sCaller As String) As Double
+    Public Function ET_GetSegmentPartFromPoint(ByVal pPolyline As ICurve, ByVal pPoint As IPoint, ByVal eExtension As esriSegmentExtension, ByVal bAsRatio As Boolean, ByVal sCaller As String) As Double
         Dim pOut As IPoint = New ESRI.ArcGIS.Geometry.Point
         Dim dAlong, dFrom As Double
         Dim bRight As Boolean
@@ -92,7 +86,7 @@ Friend Module GeometryHelpers
         Return CType(pPolygon, IPolygon)
     End Function
 
-    Public Function ET_PointDNM_Ratio(ByVal pPolyline As IPolyline, ByVal pPoint As IPoint, ByVal eExtension As esriSegmentExtension, ByVal bAsRatio As Boolean, ByVal sCaller As String) As Double
+    Public Function ET_PointDNM_Ratio(ByVal pPolyline As ICurve, ByVal pPoint As IPoint, ByVal eExtension As esriSegmentExtension, ByVal bAsRatio As Boolean, ByVal sCaller As String) As Double
         Return ET_GetSegmentPartFromPoint(pPolyline, pPoint, eExtension, bAsRatio, sCaller)
     End Function
     ''' <summary>A circle of the radius around the point, as a one-ring polygon with a true arc; Nothing for a radius of 0 or less.</summary>

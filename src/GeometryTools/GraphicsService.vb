@@ -1022,6 +1022,14 @@ NextRecord:
             Else
                 lNumFields = -1
             End If
+            ' The point is labelled with the feature's value of that field.
+            If lNumFields <> -1 Then
+                If Not IsDBNull(pFeature.Value(lNumFields)) Then
+                    sName = pFeature.Value(lNumFields).ToString
+                Else
+                    sName = ""
+                End If
+            End If
             ' QueryPoint is called with asRatio True, so the distance becomes a fraction of the
             ' length. For example, 25 along a length of 100 gives 0.25, the point a quarter of the
             ' way along.

@@ -188,7 +188,7 @@ Module ReshapeTools
                 pOID = 5
                 Dim bReturn As Boolean
                 bReturn = pPolyline.Reshape(pPath)
-                pTopoOp = pReshPolyline
+                pTopoOp = pPolyline
                 'Needed when editor snapping is turned off to avoid zero length errors in gdb
                 pTopoOp.IsKnownSimple = False
                 pTopoOp.Simplify()
